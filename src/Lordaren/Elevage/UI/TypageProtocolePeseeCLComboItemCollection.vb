@@ -1,0 +1,29 @@
+Option Explicit On
+Option Strict On
+Option Infer Off
+
+
+Imports Lordaren.Elevage.Objets
+Namespace Global.Lordaren.Elevage.UI
+
+    Public NotInheritable Class TypageProtocolePeseeCLComboItemCollection
+        Inherits GallaTor.UI.Core.ComboItemCollection(Of Objets.Belterex.TypageProtocolePeseeCL, String, TypageProtocolePeseeCLComboItem)
+
+        ''' <summary>
+        ''' Every instance passes False to the base constructor.
+        ''' </summary>
+        Public Sub New()
+            MyBase.New(False)
+        End Sub
+
+        ''' <summary>
+        ''' Wraps the value and text in a TypageProtocolePeseeCLComboItem, so callers pass only the
+        ''' pair.
+        ''' </summary>
+        Public Sub Add(id As Objets.Belterex.TypageProtocolePeseeCL, description As String)
+            MyBase.Add(New TypageProtocolePeseeCLComboItem(id, description))
+        End Sub
+
+    End Class
+
+End Namespace
