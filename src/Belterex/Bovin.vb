@@ -282,7 +282,7 @@ Namespace Belterex
 			' Both no row (Nothing) and a null column (DBNull) yield the default DateOnly, so
 			' callers test for that value to detect no event.
 			If retour IsNot Nothing AndAlso retour IsNot DBNull.Value Then
-				Return CType(retour, DateOnly)
+				Return DateOnly.FromDateTime(CDate(retour))
 			Else
 				Return Nothing
 			End If
@@ -293,12 +293,12 @@ Namespace Belterex
 
 			Dim retour As Object
 			retour = Lordaren.Data.NewEdeDataWorker.NewInstance.ExecuteScalar(
-			  CommandType.StoredProcedure, "belterex.sp_getval_BOV_DernierVelage;",
+			  CommandType.StoredProcedure, "belterex.sp_getval_BOV_DernierVelage",
 			  New Microsoft.Data.SqlClient.SqlParameter("@CpMere", bovin.CodePays),
 			  New Microsoft.Data.SqlClient.SqlParameter("@NumMere", bovin.NumeroNational),
 			  New Microsoft.Data.SqlClient.SqlParameter("@DtLimite", dtLimite))
 			If retour IsNot Nothing AndAlso retour IsNot DBNull.Value Then
-				Return CType(retour, DateOnly)
+				Return DateOnly.FromDateTime(CDate(retour))
 			Else
 				Return Nothing
 			End If
