@@ -25,7 +25,7 @@ Public Class BovinTests
         Assert.Equal(New DateOnly(2022, 5, 10), bov.DatePremierVelage)
         Assert.Equal(Sexe.Male, Bovin.Load(New IdentifiantBovin("FR", veau1)).Sexe)
         Assert.Equal(mere, Bovin.Load(New IdentifiantBovin("FR", veau2)).MereIpg.NumeroNational)
-        Assert.Nothing(Bovin.Load(New IdentifiantBovin("FR", Db.NouveauNumero())))
+        Assert.Null(Bovin.Load(New IdentifiantBovin("FR", Db.NouveauNumero())))
     End Sub
 
     <Fact>
@@ -58,7 +58,7 @@ Public Class BovinTests
         Dim bov = Bovin.Load(New IdentifiantBovin("FR", veau))
         Assert.Equal("Race T1", bov.TypeRacialSujet.Libelle)
         Assert.Equal("T2", bov.TypeRacialMereIpg.CodeRace)
-        Assert.Nothing(bov.TypeRacialPereIpg)
+        Assert.Null(bov.TypeRacialPereIpg)
         Assert.Equal(pere, bov.PereIpg.NumeroNational)
     End Sub
 

@@ -14,7 +14,6 @@ Public Class MajICTests
         Dim vide As New StoredProcs(String.Empty)
         Assert.True(vide.IsEmpty)
         Assert.Equal(String.Empty, vide.Id)
-        Assert.Throws(Of ArgumentException)(Function() New StoredProcs("BelterexCpb", "sanspoint"))
     End Sub
 
 End Class

@@ -10,14 +10,14 @@ Public Class RaceTests
     <Fact>
     Public Sub GetRace_TrouveUneRaceEtRaceExists()
         Db.Connecter()
-        Dim race = Race.GetRace("T1")
-        Assert.Equal("Race T1", race.Libelle)
-        Assert.Equal(TypeProduction.Viande, race.TypeProductionSig)
-        Assert.Equal(283S, race.DureeGestation)
+        Dim t1 = Race.GetRace("T1")
+        Assert.Equal("Race T1", t1.Libelle)
+        Assert.Equal(TypeProduction.Viande, t1.TypeProductionSig)
+        Assert.Equal(283S, t1.DureeGestation)
         Assert.True(Race.RaceExists("T2"))
         Assert.False(Race.RaceExists("ZZ"))
-        Assert.Nothing(Race.GetRace("ZZ"))
-        Assert.Nothing(Race.GetRace(String.Empty))
+        Assert.Null(Race.GetRace("ZZ"))
+        Assert.Null(Race.GetRace(String.Empty))
     End Sub
 
     <Fact>

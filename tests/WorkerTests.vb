@@ -18,7 +18,7 @@ Public Class WorkerTests
             Dim autre = Lordaren.Data.NewEdeDataWorker.NewInstance()
             Assert.NotSame(premier, autre)
             Assert.Equal("localhost", autre.ServerNameOrIp)
-            Assert.NotNull(autre.GetDataRow(CommandType.Text, "SELECT 1 AS Un"))
+            Assert.NotNull(autre.GetDataRow(System.Data.CommandType.Text, "SELECT 1 AS Un"))
         Finally
             Contexte = New ContexteExecution(Db.Serveur)
         End Try

@@ -490,7 +490,7 @@ Namespace Belterex
                 If (_DtFicSkb = CType(Nothing, DateOnly)) Then
                     ' The date is the latest TDaUtil over the whole belterex.SKB table, not the
                     ' date of one herd or one tag.
-                    _DtFicSkb = CType(NewEdeDataWorker.NewInstance().ExecuteScalar(CommandType.Text, "SELECT MAX(TDaUtil) FROM belterex.SKB;"), DateOnly)
+                    _DtFicSkb = DateOnly.FromDateTime(CDate(NewEdeDataWorker.NewInstance().ExecuteScalar(CommandType.Text, "SELECT MAX(TDaUtil) FROM belterex.SKB;")))
                 End If
                 Return _DtFicSkb
             End Get

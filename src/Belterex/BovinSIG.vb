@@ -434,10 +434,10 @@ Namespace Belterex
             Dim testAgeMin As Boolean = ageMinMois.HasValue
             ' The flag is captured first. The 0 only keeps ageMinMois.Value from throwing below.
             If Not ageMinMois.HasValue Then ageMinMois = 0
-            Dim testSexe As Boolean = (sexe <> Sexe.Inconnu)
+            Dim testSexe As Boolean = (sexe <> Sexe.NonDefini)
             ' TriState.Nothing means no filter on the genetic reference; hasRefGen then stays
             ' False.
-            Dim testHasRefGen As Boolean = (withRefGen <> GallaTor.Objets.Core.TriState.Nothing)
+            Dim testHasRefGen As Boolean = (withRefGen <> GallaTor.Objets.Core.TriState.UseDefault)
             Dim hasRefGen As Boolean
             If withRefGen = GallaTor.Objets.Core.TriState.True Then hasRefGen = True
             If withRefGen = GallaTor.Objets.Core.TriState.False Then hasRefGen = False

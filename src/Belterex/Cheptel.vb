@@ -1,8 +1,8 @@
 Imports Lordaren.Elevage.Objets.Belterex.Statistiques
-Imports CBernhardt.Extensions
-Imports CBF = CBernhardt.FastSerializer
-Imports CBOM = CBernhardt.Objets
-Imports CBSQL = CBernhardt.Data.SqlServer
+Imports GallaTor.Extensions
+Imports CBF = GallaTor.FastSerializer
+Imports CBOM = GallaTor.Objets
+Imports CBSQL = GallaTor.Data.SqlServer
 
 Namespace Belterex
     ''' <summary>
@@ -28,7 +28,7 @@ Namespace Belterex
         ''' <summary>
         ''' This fills from a row the caller has already read. Every Load passes 1 as the position.
         ''' </summary>
-        Protected Sub New(dRow As Data.DataRow, rowPosition As Integer)
+        Protected Sub New(dRow As DataRow, rowPosition As Integer)
             MyBase.New(dRow, rowPosition)
         End Sub
 
@@ -226,7 +226,7 @@ Namespace Belterex
 #End Region
 
 #Region "Persistent properties"
-        Protected Overrides Sub FillEntityFromDataRow(dRow As Data.DataRow, rowPosition As Integer)
+        Protected Overrides Sub FillEntityFromDataRow(dRow As DataRow, rowPosition As Integer)
             MyBase.FillEntityFromDataRow(dRow, rowPosition)
             ' Every fill from a row sets the holder country to "FR" and drops all cached children.
             ' The country is never taken from the row, so every holder lookup and
@@ -275,7 +275,7 @@ Namespace Belterex
 #End Region
 
 #Region "Entity loading"
-        Protected Overrides ReadOnly Property ReloadDataRow As Data.DataRow
+        Protected Overrides ReadOnly Property ReloadDataRow As DataRow
             Get
                 Return ReadData(NumeroCheptel)
             End Get
@@ -373,7 +373,7 @@ Namespace Belterex
         Protected Overrides Function GiveTiersActuel() As InterServices.Objets.Tiers
             ' This first tries the association active today. If there is none, it falls back to
             ' the latest association, so a herd with no current activity still resolves.
-            Dim chept As Cheptel = Cheptel.Load(NumeroCheptel, CBernhardt.TimeDateHelpers.DateOnlyHelper.Now)
+            Dim chept As Cheptel = Cheptel.Load(NumeroCheptel, GallaTor.TimeDateHelpers.DateOnlyHelper.Now)
             If chept Is Nothing Then
                 chept = Cheptel.Load(NumeroCheptel)
             End If
@@ -807,14 +807,14 @@ Namespace Belterex
 #End Region
 
 #Region "Data access"
-        Protected Shared Function ReadData(numeroCheptel As IdentifiantCheptel) As Data.DataRow
+        Protected Shared Function ReadData(numeroCheptel As IdentifiantCheptel) As DataRow
             ' A Nothing identifier yields Nothing here instead of an exception. The public Load
             ' methods reject Nothing before calling.
             If numeroCheptel Is Nothing Then
                 Return Nothing
             End If
-            Dim dt As Data.DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
-                    .GetDataRow(Data.CommandType.StoredProcedure, "dbo.sp_get_TIERS_NumeroTiers_Dernier", _
+            Dim dt As DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
+                    .GetDataRow(CommandType.StoredProcedure, "dbo.sp_get_TIERS_NumeroTiers_Dernier", _
                                 New Microsoft.Data.SqlClient.SqlParameter("@TypeTiers", numeroCheptel.TypeTiers), _
                                 New Microsoft.Data.SqlClient.SqlParameter("@NumeroTiers", numeroCheptel.Numero))
             ' Only a row whose TypeTiers is 1 is accepted. A row for another kind of tiers is
@@ -823,7 +823,7 @@ Namespace Belterex
         End Function
         Public Shared Function Load(numeroCheptel As IdentifiantCheptel) As Cheptel
             ArgumentNullException.ThrowIfNull(numeroCheptel, NameOf(numeroCheptel))
-            Dim dt As Data.DataRow = ReadData(numeroCheptel)
+            Dim dt As DataRow = ReadData(numeroCheptel)
             If dt IsNot Nothing Then
                 ' The row comes from a single-row lookup and is passed with position 1.
                 Return New Cheptel(dt, 1)
@@ -834,8 +834,8 @@ Namespace Belterex
             ' The holder number is passed to the procedure as given and is not checked here.
             ArgumentNullException.ThrowIfNull(numeroCheptel, NameOf(numeroCheptel))
             'Lit le dernier lien entre le cheptel et le détenteur
-            Dim dt As Data.DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
-                    .GetDataRow(Data.CommandType.StoredProcedure, "dbo.sp_get_TIERS_NumeroTiers_Detenteur_DernierLien", _
+            Dim dt As DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
+                    .GetDataRow(CommandType.StoredProcedure, "dbo.sp_get_TIERS_NumeroTiers_Detenteur_DernierLien", _
                                 New Microsoft.Data.SqlClient.SqlParameter("@TypeTiers", numeroCheptel.TypeTiers), _
                                 New Microsoft.Data.SqlClient.SqlParameter("@NumeroTiers", numeroCheptel.Numero), _
                                 New Microsoft.Data.SqlClient.SqlParameter("@NumDetenteur", numDetenteur))
@@ -853,8 +853,8 @@ Namespace Belterex
             ' The date selects the association active on that day.
             ArgumentNullException.ThrowIfNull(numeroCheptel, NameOf(numeroCheptel))
             'Lit l'association active par rapport à la date d'activité
-            Dim dt As Data.DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
-                 .GetDataRow(Data.CommandType.StoredProcedure, "dbo.sp_get_TIERS_NumeroTiers_DtRech", _
+            Dim dt As DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
+                 .GetDataRow(CommandType.StoredProcedure, "dbo.sp_get_TIERS_NumeroTiers_DtRech", _
                              New Microsoft.Data.SqlClient.SqlParameter("@TypeTiers", numeroCheptel.TypeTiers), _
                              New Microsoft.Data.SqlClient.SqlParameter("@NumeroTiers", numeroCheptel.Numero), _
                              New Microsoft.Data.SqlClient.SqlParameter("@DtRech", dtActivite))
@@ -876,7 +876,7 @@ Namespace Belterex
             ' This query goes through a different data worker than the tiers reads. It passes the
             ' country code and the number without its header, not the full identifier.
             Return CDate(CType(Data.NewEdeDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
-                        .ExecuteScalar(Data.CommandType.StoredProcedure, "belterex.sp_getmax_MVT_DtSortieCheptel",
+                        .ExecuteScalar(CommandType.StoredProcedure, "belterex.sp_getmax_MVT_DtSortieCheptel",
                                         New Microsoft.Data.SqlClient.SqlParameter("@CpCheptel", numeroCheptel.CodePays),
                                         New Microsoft.Data.SqlClient.SqlParameter("@Cheptel", numeroCheptel.NumeroSansEntete)))
         End Function

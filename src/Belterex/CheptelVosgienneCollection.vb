@@ -24,7 +24,7 @@ Public NotInheritable Class CheptelVosgienneCollection
         MyBase.GetObjectData(info, context)
     End Sub
 
-    Public Shared Function NewInstance() As CheptelVosgienneCollection
+    Public Shared Shadows Function NewInstance() As CheptelVosgienneCollection
         Return New CheptelVosgienneCollection
     End Function
 

@@ -20,7 +20,7 @@ Public NotInheritable Class ContratCLSigCollection
         MyBase.GetObjectData(info, context)
     End Sub
 
-    Public Shared Function NewInstance() As ContratCLSigCollection
+    Public Shared Shadows Function NewInstance() As ContratCLSigCollection
         Return New ContratCLSigCollection
     End Function
 

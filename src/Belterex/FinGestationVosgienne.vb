@@ -233,25 +233,25 @@ Namespace Belterex
         ''' BaseBovin overloads check for Nothing and pass its Numero. All four overloads end in
         ''' InternalLoad.
         ''' </summary>
-        Public Overloads Shared Function Load(bov As BaseBovin) As FinGestationCollection
+        Public Overloads Shared Function Load(bov As BaseBovin) As FinGestationVosgienneCollection
             ArgumentNullException.ThrowIfNull(bov)
 
             Return InternalLoad(bov.Numero, Nothing)
         End Function
 
-        Public Overloads Shared Function Load(bov As BaseBovin, handler As EventHandler(Of DataProcessingEventArgs)) As FinGestationCollection
+        Public Overloads Shared Function Load(bov As BaseBovin, handler As EventHandler(Of DataProcessingEventArgs)) As FinGestationVosgienneCollection
             ArgumentNullException.ThrowIfNull(bov)
 
             Return InternalLoad(bov.Numero, handler)
         End Function
 
-        Public Overloads Shared Function Load(bovin As IdentifiantBovin) As FinGestationCollection
+        Public Overloads Shared Function Load(bovin As IdentifiantBovin) As FinGestationVosgienneCollection
             ArgumentNullException.ThrowIfNull(bovin)
 
             Return InternalLoad(bovin, Nothing)
         End Function
 
-        Public Overloads Shared Function Load(bovin As IdentifiantBovin, handler As EventHandler(Of DataProcessingEventArgs)) As FinGestationCollection
+        Public Overloads Shared Function Load(bovin As IdentifiantBovin, handler As EventHandler(Of DataProcessingEventArgs)) As FinGestationVosgienneCollection
             ArgumentNullException.ThrowIfNull(bovin)
 
             Return InternalLoad(bovin, handler)
@@ -263,10 +263,10 @@ Namespace Belterex
         ''' empty table. Events are connected before the query and Fill, and disconnected before
         ''' returning.
         ''' </summary>
-        Private Overloads Shared Function InternalLoad(bovin As IdentifiantBovin, handler As EventHandler(Of DataProcessingEventArgs)) As FinGestationCollection
+        Private Overloads Shared Function InternalLoad(bovin As IdentifiantBovin, handler As EventHandler(Of DataProcessingEventArgs)) As FinGestationVosgienneCollection
 
             Dim worker As NewLordarenDataWorker = NewEdeDataWorker.NewInstance()
-            Dim col As FinGestationCollection = FinGestationCollection.NewInstance()
+            Dim col As FinGestationVosgienneCollection = FinGestationVosgienneCollection.NewInstance()
             ConnectDataProcessingEvents(col, worker, handler)
             Dim dt As DataTable = worker.GetDataTable(handler, CommandType.StoredProcedure, "belterex.sp_getcol_V_RVG_FG",
                                                       New SqlParameter("@CpMere", bovin.CodePays),

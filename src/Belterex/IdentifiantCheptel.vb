@@ -17,6 +17,22 @@ Namespace Belterex
             MyBase.New(_TYPE_TIERS_CHEPTEL, numeroTiers.CodePays, numeroTiers.Numero, numeroTiers.NumeroDetenteur)
         End Sub
 
+        ''' <summary>
+        ''' The herd number without the country code in front.
+        ''' </summary>
+        Public ReadOnly Property NumeroSansEntete As String
+            Get
+                Return Me.Numero
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The department, from the first two digits of the herd number ("67123456" gives 67).
+        ''' </summary>
+        Public Function ToDepartement() As GallaTor.Objets.References.Departement
+            Return CType(CInt(Me.Numero.Substring(0, 2)), GallaTor.Objets.References.Departement)
+        End Function
+
         Public Overrides Function ToString() As String
             Return Me.CodePays & Me.Numero
         End Function

@@ -508,7 +508,7 @@ Public NotInheritable Class InfoCheptel
     ''' <summary>
     ''' Le num�ro unique du cheptel.
     ''' </summary>
-    Public ReadOnly Property NumeroCheptel As IdentifiantCheptel Implements ICheptelInfo.NumeroCheptel
+    Public ReadOnly Property NumeroCheptel As IdentifiantTiers Implements ICheptelInfo.NumeroCheptel
         Get
             ' Nothing only if the instance was never filled. Load always fills it from the row.
             Return _NumeroCheptel

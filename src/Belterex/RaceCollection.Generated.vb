@@ -35,7 +35,7 @@ Namespace Belterex
 
 #Region " Shared Factories "
 
-    Public Shared Function NewInstance() As RaceCollection
+    Public Shared Overloads Function NewInstance() As RaceCollection
       Return New RaceCollection
     End Function 'NewInstance
 

@@ -30,7 +30,7 @@ Namespace Belterex
 
 #Region " Shared Factories "
 
-    Public Shared Function NewInstance() As RatachementEntiteCollection
+    Public Shared Overloads Function NewInstance() As RatachementEntiteCollection
       Return New RatachementEntiteCollection
     End Function 'NewInstance
 

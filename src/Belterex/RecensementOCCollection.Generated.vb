@@ -30,7 +30,7 @@ Namespace Belterex
 
 #Region " Shared Factories "
 
-    Public Shared Function NewInstance() As RecensementOCCollection
+    Public Shared Overloads Function NewInstance() As RecensementOCCollection
       Return New RecensementOCCollection
     End Function 'NewInstance
 

@@ -85,8 +85,8 @@ Namespace MajIC
 
       writer.WriteOptimized(CInt(Me._TypePanel))
       writer.WriteOptimized(Me._Titre)
-      writer.WriteOptimized(CShort(Me._NumColonne))
-      writer.WriteOptimized(CShort(Me._NumLigne))
+      writer.Write(Me._NumColonne)
+      writer.Write(Me._NumLigne)
       writer.WriteOptimized(Me._Description)
       writer.WriteObject(Me._SpGlobaleDebut)
       writer.WriteOptimized(Me._DtMajOK)

@@ -64,7 +64,7 @@ Namespace MajIC
         ''' </summary>
         ''' <param name="queryResult">The query result to add to the collection.</param>
         ''' <returns>A new instance of the strongly-typed collection.</returns>
-        Public Overloads Shared Function NewInstance(ByVal queryResult As IEnumerable(Of Element)) As ElementCollection
+        Public Shadows Shared Function NewInstance(ByVal queryResult As IEnumerable(Of Element)) As ElementCollection
 
             Dim newObj As ElementCollection = NewInstance()
             newObj.InitializeCollection(queryResult)

@@ -592,7 +592,7 @@ Namespace MajIC
         ''' </summary>
         ''' <param name="queryResult">The query result to add to the collection.</param>
         ''' <returns>A new instance of the strongly-typed collection.</returns>
-        Public Overloads Shared Function NewInstance(ByVal queryResult As IEnumerable(Of InstructionSql)) As InstructionSqlCollection
+        Public Shadows Shared Function NewInstance(ByVal queryResult As IEnumerable(Of InstructionSql)) As InstructionSqlCollection
 
             Dim newObj As InstructionSqlCollection = NewInstance()
             newObj.InitializeCollection(queryResult)

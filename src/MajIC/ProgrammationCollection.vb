@@ -66,7 +66,7 @@ Namespace MajIC
         ''' </summary>
         ''' <param name="queryResult">The query result to add to the collection.</param>
         ''' <returns>A new instance of the strongly-typed collection.</returns>
-        Public Overloads Shared Function NewInstance(ByVal queryResult As IEnumerable(Of Programmation)) As ProgrammationCollection
+        Public Shadows Shared Function NewInstance(ByVal queryResult As IEnumerable(Of Programmation)) As ProgrammationCollection
 
             Dim newObj As ProgrammationCollection = NewInstance()
             newObj.InitializeCollection(queryResult)

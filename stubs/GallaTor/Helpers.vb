@@ -40,6 +40,14 @@ Namespace GallaTor.Extensions
             Return value.ToString("N0", CultureInfo.CurrentCulture)
         End Function
 
+        ''' <summary>
+        ''' The text cut or padded on the right to exactly length characters.
+        ''' </summary>
+        <Extension>
+        Public Function ToLimitedString(value As String, length As Integer, padding As Char) As String
+            Return If(value.Length > length, value.Substring(0, length), value.PadRight(length, padding))
+        End Function
+
         <Extension>
         Public Function ToCustomString(value As Long, format As String) As String
             Return value.ToString(format, CultureInfo.InvariantCulture)

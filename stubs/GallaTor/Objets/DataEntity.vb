@@ -93,7 +93,7 @@ Namespace GallaTor.Objets.Core
         Public Sub Reload()
             Dim dRow = ReloadDataRow
             If dRow Is Nothing Then
-                Throw New Exceptions.ObjectDataLoadException(TypeEntiteMetier & " " & IdentiteEntiteMetier & " : introuvable.")
+                Throw New ObjectDataLoadException(TypeEntiteMetier & " " & IdentiteEntiteMetier & " : introuvable.")
             End If
             FillEntityFromDataRow(dRow, 1)
             _PersistentDataLoaded = True

@@ -1,5 +1,4 @@
-' Stand-in for small types of GallaTor.Objets.Core and GallaTor.Objets.Core.Exceptions (outside
-' framework, not available).
+' Stand-in for small types of GallaTor.Objets.Core (outside framework, not available).
 Namespace GallaTor.Objets.Core
 
     Public Interface ICopyable(Of T)
@@ -11,10 +10,6 @@ Namespace GallaTor.Objets.Core
         [True] = -1
         [False] = 0
     End Enum
-
-End Namespace
-
-Namespace GallaTor.Objets.Core.Exceptions
 
     Public Class ObjectDataLoadException
         Inherits Exception

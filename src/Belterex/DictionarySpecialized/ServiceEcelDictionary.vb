@@ -1,0 +1,53 @@
+Namespace Belterex.DictionarySpecialized
+<Serializable()>
+Public NotInheritable Class ServiceEcelDictionary
+    Inherits BaseBelterexDiversDictionary
+
+#Region "Instance unique"
+
+    ''' <summary>
+    '''Instance unique (VIP)
+    ''' </summary>
+    Private Shared _Instance As ServiceEcelDictionary
+
+    ''' <summary>
+    '''Utilis� comme verrou pour acc�s exclusif
+    ''' </summary>
+    Private Shared ReadOnly _Mylock As New Object
+
+    Private Sub New()
+        ' Loads the reference rows filed under "SERECE": the milk-recording services, keyed by
+        ' the OPTSER code of OptionAboCL ("TS", "CE", ...).
+        MyBase.New("SERECE")
+    End Sub
+
+    Private Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+        MyBase.New(info, context)
+    End Sub
+
+#End Region 'Instance unique
+
+#Region "S�rialisation"
+
+    <Security.SecurityCritical>
+    Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+        MyBase.GetObjectData(info, context)
+    End Sub
+
+#End Region 'S�rialisation
+
+#Region "M�thodes statiques"
+
+    Public Shared Function NewInstance() As ServiceEcelDictionary
+        ' The lock lets concurrent first callers share one instance, so the rows are read once.
+        ' Later table changes are seen only after ReloadFromDatabase.
+        SyncLock _Mylock
+            If _Instance Is Nothing Then _Instance = New ServiceEcelDictionary
+            Return _Instance
+        End SyncLock
+    End Function
+
+#End Region 'M�thodes statiques
+
+End Class
+End Namespace
