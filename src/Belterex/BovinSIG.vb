@@ -355,7 +355,7 @@ Namespace Belterex
                                                                            New SqlParameter("@PaysBovin", bovin.CodePays), _
                                                                            New SqlParameter("@Bovin", bovin.NumeroNational))
 
-            If (res IsNot Nothing) AndAlso (res IsNot DBNull.Value) Then Return CType(res, DateOnly)
+            If (res IsNot Nothing) AndAlso (res IsNot DBNull.Value) Then Return DateOnly.FromDateTime(CDate(res))
 
             Return Nothing
         End Function
@@ -368,7 +368,7 @@ Namespace Belterex
                                                                            New SqlParameter("@CpMere", bovin.CodePays), _
                                                                            New SqlParameter("@NumMere", bovin.NumeroNational))
 
-            If (res IsNot Nothing) AndAlso (res IsNot DBNull.Value) Then Return CType(res, DateOnly)
+            If (res IsNot Nothing) AndAlso (res IsNot DBNull.Value) Then Return DateOnly.FromDateTime(CDate(res))
 
             Return Nothing
         End Function
