@@ -553,9 +553,9 @@ Namespace MajIC
 
             Set(ByVal value As Date)
                 If Not Object.Equals(Me._DtMajOK, value) Then
-                    MyBase.OnPropertyChanging(New String() {"DateMajOk", "LibelleDateMajOk"})
+                    MyBase.OnPropertyChanging(New String() {"DateMajOk", "LibelleMajOk"})
                     Me._DtMajOK = value
-                    MyBase.OnPropertyChanged(New String() {"DateMajOk", "LibelleDateMajOk"})
+                    MyBase.OnPropertyChanged(New String() {"DateMajOk", "LibelleMajOk"})
                 End If
             End Set
         End Property
