@@ -3,6 +3,7 @@
 Imports System.IO
 Imports System.Reflection
 Imports System.Runtime.CompilerServices
+Imports System.Runtime.Serialization
 
 Namespace GallaTor.FastSerializer
 
@@ -13,6 +14,25 @@ Namespace GallaTor.FastSerializer
         Sub SerializeOwnedData(writer As SerializationWriter, context As Object)
         Sub DeserializeOwnedData(reader As SerializationReader, context As Object)
     End Interface
+
+    ''' <summary>
+    ''' Carries an object's own data through a SerializationInfo (ISerializable), as one byte array.
+    ''' </summary>
+    Friend Module OwnedDataInfo
+
+        Friend Sub Store(obj As IOwnedDataSerializable, info As SerializationInfo, context As Object)
+            ArgumentNullException.ThrowIfNull(info, NameOf(info))
+            Dim writer As New SerializationWriter
+            obj.SerializeOwnedData(writer, context)
+            info.AddValue("data", writer.ToArray())
+        End Sub
+
+        Friend Sub Restore(obj As IOwnedDataSerializable, info As SerializationInfo, context As Object)
+            ArgumentNullException.ThrowIfNull(info, NameOf(info))
+            obj.DeserializeOwnedData(New SerializationReader(DirectCast(info.GetValue("data", GetType(Byte())), Byte())), context)
+        End Sub
+
+    End Module
 
     Friend Enum ObjectTag As Byte
         [Nothing]

@@ -19,15 +19,11 @@ Namespace GallaTor.Objets.Core
         End Sub
 
         Protected Sub New(info As SerializationInfo, context As StreamingContext)
-            ArgumentNullException.ThrowIfNull(info, NameOf(info))
-            InternalDeserializeOwnedData(New SerializationReader(DirectCast(info.GetValue("data", GetType(Byte())), Byte())), context)
+            OwnedDataInfo.Restore(Me, info, context)
         End Sub
 
         Public Overridable Sub GetObjectData(info As SerializationInfo, context As StreamingContext) Implements ISerializable.GetObjectData
-            ArgumentNullException.ThrowIfNull(info, NameOf(info))
-            Dim writer As New SerializationWriter
-            InternalSerializeOwnedData(writer, context)
-            info.AddValue("data", writer.ToArray())
+            OwnedDataInfo.Store(Me, info, context)
         End Sub
 
         Protected Overridable Sub InternalSerializeOwnedData(writer As SerializationWriter, context As Object)
