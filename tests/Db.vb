@@ -7,7 +7,10 @@ Imports Npgsql
 ''' </summary>
 Friend Module Db
 
-    Friend ReadOnly Serveur As New ServeurSql("127.0.0.1", 5432)
+    ''' <summary>This machine's PostgreSQL; PGPORT, when set, gives another port.</summary>
+    Friend ReadOnly Port As Integer = CInt(If(Environment.GetEnvironmentVariable("PGPORT"), "5432"))
+
+    Friend ReadOnly Serveur As New ServeurSql("127.0.0.1", Port)
 
     Private ReadOnly _Verrou As New Object
 
@@ -29,7 +32,7 @@ Friend Module Db
     ''' Runs sql on database as majic; $1, $2… take the values in order.
     ''' </summary>
     Friend Sub Executer(database As String, sql As String, ParamArray values As Object())
-        Using cnx As New NpgsqlConnection($"Host=127.0.0.1;Port=5432;Database={database};Username=majic;Password=<password>"),
+        Using cnx As New NpgsqlConnection($"Host=127.0.0.1;Port={Port};Database={database};Username=majic;Password=<password>"),
               cmd As New NpgsqlCommand(sql, cnx)
             For Each v In values
                 cmd.Parameters.Add(New NpgsqlParameter With {.Value = If(v, DBNull.Value)})
