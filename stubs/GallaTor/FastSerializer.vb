@@ -221,7 +221,11 @@ Namespace GallaTor.FastSerializer
                     Next
                     Return arr
                 Case ObjectTag.Owned
-                    Dim obj = RuntimeHelpers.GetUninitializedObject(Type.GetType(MyBase.ReadString(), True))
+                    ' Built through its own parameterless constructor when it has one (a collection
+                    ' then starts as a working list), then given its data.
+                    Dim t = Type.GetType(MyBase.ReadString(), True)
+                    Dim ctor = t.GetConstructor(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic, Type.EmptyTypes)
+                    Dim obj = If(ctor IsNot Nothing, ctor.Invoke(Nothing), RuntimeHelpers.GetUninitializedObject(t))
                     _Seen.Add(obj)
                     DirectCast(obj, IOwnedDataSerializable).DeserializeOwnedData(Me, Nothing)
                     Return obj

@@ -42,7 +42,7 @@ Namespace GallaTor.Objets.Core
                 store.SetValue(Me, New List(Of T))
             End If
             For i = 1 To reader.ReadOptimizedInt32()
-                Items.Add(DirectCast(reader.ReadObject(), T))
+                Add(DirectCast(reader.ReadObject(), T))
             Next
         End Sub
 
