@@ -14,7 +14,7 @@ Namespace GallaTor.Objets.Core
         Inherits DataEntity
         Implements INotifyPropertyChanged
 
-        Private _DataState As DataState = DataState.New
+        Private _DataState As DataState ' no initializer: it would run after the serialization constructor
 
         Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
