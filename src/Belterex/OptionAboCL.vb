@@ -13,7 +13,7 @@ Namespace Belterex
     <Serializable()>
     Public NotInheritable Class OptionAboCL
         Inherits BaseObjetSig
-        Implements ICopyable(Of PeriodeProduction)
+        Implements ICopyable(Of OptionAboCL)
 
 #Region "Attributes"
 
@@ -127,8 +127,8 @@ Namespace Belterex
             End With
         End Sub
 
-        Public Function Copy() As PeriodeProduction Implements ICopyable(Of PeriodeProduction).Copy
-            Return CType(MyBase.CopyCore(), PeriodeProduction)
+        Public Function Copy() As OptionAboCL Implements ICopyable(Of OptionAboCL).Copy
+            Return CType(MyBase.CopyCore(), OptionAboCL)
         End Function
 
 #End Region
