@@ -70,7 +70,9 @@ Namespace GallaTor.Data.SqlServer
                 If p Is Nothing Then Continue For
                 Dim name = p.ParameterName.TrimStart("@"c)
                 names.Add(name & " => @" & name)
-                cmd.Parameters.Add(New NpgsqlParameter(name, If(p.Value, DBNull.Value)))
+                ' As SqlClient does, an enum goes as its underlying integer.
+                Dim value = If(TypeOf p.Value Is [Enum], Convert.ChangeType(p.Value, [Enum].GetUnderlyingType(p.Value.GetType())), p.Value)
+                cmd.Parameters.Add(New NpgsqlParameter(name, If(value, DBNull.Value)))
             Next
             If commandType = CommandType.StoredProcedure Then
                 cmd.CommandText = "SELECT * FROM " & commandText & "(" & String.Join(", ", names) & ")"
