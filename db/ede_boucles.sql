@@ -126,18 +126,17 @@ CREATE VIEW belterex.V_REPOC_I1_SEUL AS
       AND NOT EXISTS (SELECT 1 FROM belterex.REPOC d
                       WHERE d.CpRep = r.CpRep AND d.NumRep = r.NumRep AND d.TyComm = 'I' AND d.SsTyCo = '2');
 
-CREATE FUNCTION belterex.sp_get_REPOC(CpRep text, NumRep text, TyComm text, SsTyCo text, FicFab text)
-RETURNS SETOF belterex.REPOC LANGUAGE sql STABLE AS $$
-    SELECT * FROM belterex.REPOC r
-    WHERE r.CpRep = sp_get_REPOC.CpRep AND r.NumRep = sp_get_REPOC.NumRep AND r.TyComm = sp_get_REPOC.TyComm
-      AND r.SsTyCo = sp_get_REPOC.SsTyCo AND r.FicFab = sp_get_REPOC.FicFab;
-$$;
-
 CREATE FUNCTION belterex.sp_get_REPOC_SansFicFab(CpRep text, NumRep text, TyComm text, SsTyCo text)
 RETURNS SETOF belterex.REPOC LANGUAGE sql STABLE AS $$
     SELECT * FROM belterex.REPOC r
     WHERE r.CpRep = sp_get_REPOC_SansFicFab.CpRep AND r.NumRep = sp_get_REPOC_SansFicFab.NumRep
       AND r.TyComm = sp_get_REPOC_SansFicFab.TyComm AND r.SsTyCo = sp_get_REPOC_SansFicFab.SsTyCo;
+$$;
+
+CREATE FUNCTION belterex.sp_get_REPOC(CpRep text, NumRep text, TyComm text, SsTyCo text, FicFab text)
+RETURNS SETOF belterex.REPOC LANGUAGE sql STABLE AS $$
+    SELECT * FROM belterex.sp_get_REPOC_SansFicFab(sp_get_REPOC.CpRep, sp_get_REPOC.NumRep, sp_get_REPOC.TyComm, sp_get_REPOC.SsTyCo) r
+    WHERE r.FicFab = sp_get_REPOC.FicFab;
 $$;
 
 CREATE FUNCTION belterex.sp_getcol_REPOC(CpCheptel text, Cheptel text, TyComm text, SsTyCo text)

@@ -91,13 +91,16 @@ Public Class BoucleTests
     End Sub
 
     <Fact>
-    Public Sub BoucleOvinCaprin_ParCleComplete_SansFichierFabricant_EtDeuxiemeRepere()
+    Public Sub BouclesOvinCaprin_ParCle_SansFichierFabricant_StockEtI1Seuls()
         Db.Connecter()
         Dim chept = Db.NouveauNumero(), paire = NumeroRepere(), seule = NumeroRepere()
         InsererRepoc(chept, paire, "I", "1", #2024-02-01#)
         InsererRepoc(chept, paire, "I", "2", #2024-02-01#)
-        InsererRepoc(chept, seule, "I", "1", #2024-02-01#)
+        InsererRepoc(chept, seule, "I", "1", #2024-02-10#)
         InsererRepoc(chept, seule, "R", "1", #2024-02-01#)
+        InsererRepoc(chept, NumeroRepere(), "I", "1", #2023-02-10#)
+        Dim id As New IdentifiantCheptel("FR", chept)
+        Dim debut As New DateOnly(2024, 1, 1), fin As New DateOnly(2024, 12, 31)
 
         Dim bouc = BoucleOvinCaprin.Load("FR", paire, "I", "1", "F1")
         Assert.Equal("Boucle I1", bouc.LibProduit)
@@ -108,19 +111,6 @@ Public Class BoucleTests
         Assert.Equal(TriState.False, BoucleOvinCaprin.Load("FR", seule, "I", "1").HasDeuxiemeRepere)
         Assert.Equal(TriState.UseDefault, BoucleOvinCaprin.Load("FR", seule, "R", "1").HasDeuxiemeRepere)
         Assert.Throws(Of ArgumentException)(Function() BoucleOvinCaprin.Load("FR", seule, "C", "1"))
-    End Sub
-
-    <Fact>
-    Public Sub BouclesOvinCaprin_StockDuCheptel_EtI1SeulsEntreDeuxDates()
-        Db.Connecter()
-        Dim chept = Db.NouveauNumero(), paire = NumeroRepere(), seule = NumeroRepere()
-        InsererRepoc(chept, paire, "I", "1", #2024-02-01#)
-        InsererRepoc(chept, paire, "I", "2", #2024-02-01#)
-        InsererRepoc(chept, seule, "I", "1", #2024-02-10#)
-        InsererRepoc(chept, NumeroRepere(), "I", "1", #2023-02-10#)
-        Dim id As New IdentifiantCheptel("FR", chept)
-        Dim debut As New DateOnly(2024, 1, 1), fin As New DateOnly(2024, 12, 31)
-
         Assert.Equal(3, BoucleOvinCaprinCollection.Load(id, "I", "1").Count)
         Assert.Equal(seule, Assert.Single(BoucleOvinCaprinCollection.LoadUniquementI1(id, debut, fin)).NumRepere)
         Assert.Equal(1, BoucleOvinCaprinCollection.GetCountUniquementI1(id, debut, fin))
