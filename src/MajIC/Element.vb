@@ -192,20 +192,20 @@ Namespace MajIC
 
       ' Validation stops at the first failure, so only one warning is shown per attempt.
       If (String.IsNullOrEmpty(Me._Titre)) Then
-        UserMessage.MessageWarning(Me.WarnTitleSaisieIncomplete, "Le titre de l'�l�ment est obligatoire !")
+        UserMessage.MessageWarning(Me.WarnTitleSaisieIncomplete, "Le titre de l'élément est obligatoire !")
         e.Validated = False
         Return
       End If
 
       ' 0 counts as not entered, so valid column and line numbers are 1 to 255.
       If (Me._NumColonne = 0) Then
-        UserMessage.MessageWarning(Me.WarnTitleSaisieIncomplete, "Le num�ro de colonne est obligatoire !")
+        UserMessage.MessageWarning(Me.WarnTitleSaisieIncomplete, "Le numéro de colonne est obligatoire !")
         e.Validated = False
         Return
       End If
 
       If (Me._NumLigne = 0) Then
-        UserMessage.MessageWarning(Me.WarnTitleSaisieIncomplete, "Le num�ro de ligne est obligatoire !")
+        UserMessage.MessageWarning(Me.WarnTitleSaisieIncomplete, "Le numéro de ligne est obligatoire !")
         e.Validated = False
       End If
     End Sub

@@ -277,7 +277,7 @@ Namespace MajIC
             ' Validations des donn�es de type Integer
             If Me._CdElement = 0 And Me.DataState <> GallaTor.Objets.Core.DataState.Deleted Then
                 ' Zero means no element. A row being deleted is exempt.
-                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "Le code de l'�l�ment rattach� est obligatoire !")
+                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "Le code de l'élément rattaché est obligatoire !")
                 e.Validated = False
                 Exit Sub
             End If
@@ -294,7 +294,7 @@ Namespace MajIC
             ' Mode d'effacement
             If Me._ModeEffacement = 0 Then
                 ' A ModeEffacement of 0 counts as undefined.
-                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "Le mode d'effacement doit �tre d�fini !")
+                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "Le mode d'effacement doit être défini !")
                 e.Validated = False
                 Exit Sub
             End If
@@ -303,7 +303,7 @@ Namespace MajIC
             If String.IsNullOrEmpty(Me._CondEffacement) And
                 Me._ModeEffacement = Lordaren.Elevage.Objets.MajIC.ModeEffacement.EffacementParSql Then
                 ' Only EffacementParSql uses the condition; other modes may leave it empty.
-                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "Les conditions d'effacement de la table locale sont obligatoire si l'effacement de la table locale est r�gl� sur 'EffacementParSql' !")
+                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "Les conditions d'effacement de la table locale sont obligatoire si l'effacement de la table locale est réglé sur 'EffacementParSql' !")
                 e.Validated = False
                 Exit Sub
             End If
@@ -349,7 +349,7 @@ Namespace MajIC
             If Me._SpChargement Is Nothing OrElse
                 Me._SpChargement.IsEmpty Then
                 ' Only the loading procedure is mandatory. SpDebut and SpFin may stay empty.
-                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "La proc�dure de chargement obligatoire !")
+                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "La procédure de chargement obligatoire !")
                 e.Validated = False
                 Exit Sub
             End If
@@ -360,7 +360,7 @@ Namespace MajIC
                 ' SpChargement is known to be non-empty here. All three procedures must run in one
                 ' database, the one read from BDLocale.
                 If Me._SpDebut.DBName <> Me._SpChargement.DBName Then
-                    UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "La proc�dure � traiter avant le chargement doit figurer dans la m�me base de donn�es que la proc�dure de chargement !")
+                    UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "La procédure à traiter avant le chargement doit figurer dans la même base de données que la procédure de chargement !")
                     e.Validated = False
                     Exit Sub
                 End If
@@ -370,7 +370,7 @@ Namespace MajIC
             If Not Me._SpFin Is Nothing AndAlso
                 Not Me._SpFin.IsEmpty Then
                 If Me._SpFin.DBName <> Me._SpChargement.DBName Then
-                    UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "La proc�dure � traiter apr�s le chargement doit figurer dans la m�me base de donn�es que la proc�dure de chargement !")
+                    UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "La procédure à traiter après le chargement doit figurer dans la même base de données que la procédure de chargement !")
                     e.Validated = False
                     Exit Sub
                 End If
