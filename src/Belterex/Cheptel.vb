@@ -875,10 +875,12 @@ Namespace Belterex
             ArgumentNullException.ThrowIfNull(numeroCheptel, NameOf(numeroCheptel))
             ' This query goes through a different data worker than the tiers reads. It passes the
             ' country code and the number without its header, not the full identifier.
-            Return CDate(CType(Data.NewEdeDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
+            Dim res As Object = CType(Data.NewEdeDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
                         .ExecuteScalar(CommandType.StoredProcedure, "belterex.sp_getmax_MVT_DtSortieCheptel",
                                         New Microsoft.Data.SqlClient.SqlParameter("@CpCheptel", numeroCheptel.CodePays),
-                                        New Microsoft.Data.SqlClient.SqlParameter("@Cheptel", numeroCheptel.NumeroSansEntete)))
+                                        New Microsoft.Data.SqlClient.SqlParameter("@Cheptel", numeroCheptel.NumeroSansEntete))
+            ' A herd with no exit gets a null, returned as the default date.
+            Return If(IsDBNull(res), Nothing, CDate(res))
         End Function
 #End Region
 
