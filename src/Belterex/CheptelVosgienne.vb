@@ -146,7 +146,7 @@ Public Class CheptelVosgienne
         Get
             ' The holder is loaded on every read, not taken from the DetenteurActuel cache. det is
             ' dereferenced without a check, so a holder must exist for the current number.
-            Dim det = Detenteur.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
+            Dim det = DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
             If Me.DateFinActivite <> New DateOnly Then
                 ' The dates come from ToShortDateString and follow the current culture, even
                 ' though the pattern is formatted invariantly. Example: "123 [FR 88001234] - name
@@ -182,14 +182,14 @@ Public Class CheptelVosgienne
 
     Public Overrides ReadOnly Property LibelleNumeroDetenteurNom As String
         Get
-            Dim det = Detenteur.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
+            Dim det = DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
             Return "FR {0} - {1}".ToFormatInvariant(NumeroDetenteurActuel, det.NomComplet)
         End Get
     End Property
 
     Public Overrides ReadOnly Property LibelleNumeroDetenteurNomDate As String
         Get
-            Dim det = Detenteur.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
+            Dim det = DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
 
             If Me.DateFinActivite <> Nothing Then
                 Return "FR {0} - {1} ({2}-{3})".ToFormatInvariant(NumeroDetenteurActuel, det.NomComplet, Me.DateDebutActivite.ToShortDateString, Me.DateFinActivite.ToShortDateString)
@@ -205,13 +205,13 @@ Public Class CheptelVosgienne
 
     Public Overrides ReadOnly Property LibelleDenominationSeul As String
         Get
-            Return Detenteur.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel).NomComplet
+            Return DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel).NomComplet
         End Get
     End Property
 
     Public Overrides ReadOnly Property LibelleDenominationDate As String
         Get
-            Dim det = Detenteur.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
+            Dim det = DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
 
             If Me.DateFinActivite <> Nothing Then
                 ' Passing Nothing as the provider means the current culture applies. All arguments
