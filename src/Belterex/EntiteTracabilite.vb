@@ -367,7 +367,7 @@ Namespace Belterex
             Get
                 ' The last period is the last item in collection order. Nothing is returned when
                 ' there are none.
-                If _Periodes.Count <> 0 Then
+                If Periodes.Count <> 0 Then
                     Return _Periodes.Item(_Periodes.Count - 1)
                 End If
 
