@@ -3,16 +3,29 @@ Imports Lordaren.Elevage.Objets.Belterex
 
 ''' <summary>
 ''' Loads the animal whose country code and national number are given on the command line from
-''' this machine's PostgreSQL, and prints what came back.
+''' this machine's PostgreSQL, and the herd of that country whose number may follow, and prints
+''' what came back.
 ''' </summary>
 Module Program
 
     Function Main(args As String()) As Integer
-        If args.Length <> 2 Then
-            Console.WriteLine("Usage: Example <code pays> <numéro national>   (ex. : Example FR 6712345678)")
+        If args.Length < 2 OrElse args.Length > 3 Then
+            Console.WriteLine("Usage: Example <code pays> <numéro national> [<numéro de cheptel>]   (ex. : Example FR 6712345678 67123456)")
             Return 2
         End If
         Contexte = New ContexteExecution(New Lordaren.Core.Data.ServeurSql("127.0.0.1", 5432))
+
+        If args.Length = 3 Then
+            Dim chept = Cheptel.Load(New IdentifiantCheptel(args(0), args(2)))
+            If chept Is Nothing Then
+                Console.WriteLine("Aucun cheptel n'a le numéro {0} {1}.", args(0), args(2))
+            Else
+                Console.WriteLine("Cheptel          : {0}", chept.FormattedNumeroTiers)
+                Console.WriteLine("Détenteur        : {0} {1}", chept.NumeroDetenteurActuelComplet, If(chept.DetenteurActuel Is Nothing, "", chept.DetenteurActuel.NomComplet))
+                Console.WriteLine("Actif depuis le  : {0:dd/MM/yyyy}", chept.DateDebutActivite)
+                Console.WriteLine("Bovins présents  : {0}", chept.NombreBovinsPresents)
+            End If
+        End If
 
         Dim bov = Bovin.Load(New IdentifiantBovin(args(0), args(1)))
         If bov Is Nothing Then
