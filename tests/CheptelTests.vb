@@ -135,6 +135,28 @@ Public Class CheptelTests
     End Sub
 
     <Fact>
+    Public Sub Cheptel_SansSousDonnees_ValeursVidesSansErreur()
+        Db.Connecter()
+        Dim num = Db.NouveauNumero()
+        InsererTiers(num, Db.NouveauNumero(), #2015-01-01#, Nothing)
+        Db.Ede("INSERT INTO belterex.CL_UL (CpUL, UL, Cheptel, SectCL, DtCessation) VALUES ('FR', $1, $2, 'T01', '2010-01-01')", Db.NouveauNumero(), num)
+
+        Dim chept = Cheptel.Load(New IdentifiantCheptel("FR", num))
+        Assert.Null(chept.UniteLaitiereActive)
+        Assert.Equal("", chept.SecteurCL)
+        Assert.Null(chept.DetenteurActuel)
+        Assert.Equal("", chept.Mail)
+        Assert.Equal(0, chept.NombreBovinsPresents)
+        Assert.Null(chept.InventaireBovinsPresents)
+        Assert.Empty(chept.PeriodesConduite)
+        Assert.Empty(chept.EditionsBelterex)
+        Assert.Null(chept.IndicatifOvinCaprinActif)
+        Assert.False(chept.EstAbonneNotifElec)
+        Assert.Equal("", chept.InfoCheptelCategorie)
+        Assert.Equal("TIERS " & num, DirectCast(chept, IAdresse).Nom)
+    End Sub
+
+    <Fact>
     Public Sub CheptelVosgienne_Load_SonDetenteurRvgEtSesLibelles()
         Db.Connecter()
         Dim num = Db.NouveauNumero(), det = Db.NouveauNumero(), autre = Db.NouveauNumero()
