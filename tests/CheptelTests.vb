@@ -77,7 +77,7 @@ Public Class CheptelTests
         Dim chept = Cheptel.Load(New IdentifiantCheptel("FR", num))
         Assert.Equal(Nothing, Cheptel.GetMaxDateSortieBovin(chept))
         Db.Ede("INSERT INTO belterex.MVT (CpBovin, Bovin, CpCheptel, Cheptel, TDentree, TDSortie, Sexe, TDNais) VALUES
-                ('FR', $2, 'FR', $1, '2020-01-01', '2021-03-04', 2, '2019-01-01'), ('FR', $3, 'FR', $1, '2020-01-01', '2022-05-06', 1, '2019-01-01')",
+                ('FR', $2, 'FR', $1, '2020-01-01', '2021-03-04', '2', '2019-01-01'), ('FR', $3, 'FR', $1, '2020-01-01', '2022-05-06', '1', '2019-01-01')",
                num, Db.NouveauNumero(), Db.NouveauNumero())
         Assert.Equal(#2022-05-06#, Cheptel.GetMaxDateSortieBovin(chept.NumeroCheptel))
     End Sub
@@ -100,7 +100,7 @@ Public Class CheptelTests
         Db.Ede("INSERT INTO belterex.RAT (CpCheptel, Cheptel, CpEntite, Entite, Espece, TDDebRa, TDFinRa) VALUES ('FR', $1, 'FR', $2, 'P', '2015-01-01', '2016-01-01'), ('FR', $1, 'FR', $2, 'P', '2017-01-01', NULL)", num, ent)
         Db.Ede("INSERT INTO belterex.INDICATIF_OC (CpCheptel, Cheptel, Indicatif, TDDebAff, TDFinAff) VALUES ('FR', $1, '111111', '2015-01-01', '2016-01-01'), ('FR', $1, '222222', '2016-01-01', NULL)", num)
         Db.Ede("INSERT INTO belterex.MVT (CpBovin, Bovin, CpCheptel, Cheptel, TDentree, TDSortie, Sexe, TDNais) VALUES
-                ('FR', $2, 'FR', $1, '2020-01-01', NULL, 2, '2019-01-01'), ('FR', $3, 'FR', $1, '2020-01-01', '2021-01-01', 1, '2019-01-01')", num, Db.NouveauNumero(), Db.NouveauNumero())
+                ('FR', $2, 'FR', $1, '2020-01-01', NULL, '2', '2019-01-01'), ('FR', $3, 'FR', $1, '2020-01-01', '2021-01-01', '1', '2019-01-01')", num, Db.NouveauNumero(), Db.NouveauNumero())
         Db.Ede("INSERT INTO belterex.EDI (Cheptel, TDaEdit, NbPages, TypDoc, TDaDebPer, TDaFinPer) VALUES
                 ($1, '2024-01-10 10:00', 3, 'B', '2023-01-01', '2023-12-31'), ($1, '2024-02-10 10:00', 1, 'O', '2023-01-01', '2023-12-31')", num)
         Db.Ede("INSERT INTO stats.ETAT_STOCK_N98 (CpCheptel, NumCheptel, NbDisponibles, NbUtilisees, DMAJ) VALUES ('FR', $1, 7, 3, '2024-01-01')", num)
