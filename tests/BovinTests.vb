@@ -1,3 +1,4 @@
+Imports GallaTor.Objets.Core
 Imports Lordaren.Elevage.Objets.Belterex
 Imports Xunit
 
@@ -60,6 +61,67 @@ Public Class BovinTests
         Assert.Equal("T2", bov.TypeRacialMereIpg.CodeRace)
         Assert.Null(bov.TypeRacialPereIpg)
         Assert.Equal(pere, bov.PereIpg.NumeroNational)
+    End Sub
+
+    <Fact>
+    Public Sub BovinCollection_MulticritereEtVeauxSoumisCPB()
+        Db.Connecter()
+        Dim chept = Db.NouveauNumero(), a = Db.NouveauNumero(), b = Db.NouveauNumero(), c = Db.NouveauNumero(), d = Db.NouveauNumero(), e = Db.NouveauNumero()
+        Db.Ede("INSERT INTO belterex.BOV (CpBovin, NumBovin, Sexe, DtNaissance, CpNaisseur, NumNaisseur, DernRefGen) VALUES
+                ('FR', $1, 'F', '2020-01-01', NULL, NULL, 'G1'), ('FR', $2, 'F', '2020-01-01', NULL, NULL, NULL), ('FR', $3, 'M', '2020-01-01', NULL, NULL, 'G1'),
+                ('FR', $4, 'F', '2023-06-01', 'FR', $6, 'G1'), ('FR', $5, 'F', '2020-01-01', 'FR', $6, 'G1')", a, b, c, d, e, chept)
+        Db.Ede("INSERT INTO belterex.MVT (CpBovin, Bovin, CpCheptel, Cheptel, TDentree, TDSortie, Sexe, TDNais) VALUES
+                ('FR', $1, 'FR', $6, '2021-01-01', NULL, '2', '2020-01-01'), ('FR', $2, 'FR', $6, '2021-01-01', NULL, '2', '2020-01-01'),
+                ('FR', $3, 'FR', $6, '2021-01-01', NULL, '1', '2020-01-01'), ('FR', $4, 'FR', $6, '2023-06-01', NULL, '2', '2023-06-01'),
+                ('FR', $5, 'FR', $6, '2020-01-01', '2022-01-01', '2', '2020-01-01')", a, b, c, d, e, chept)
+        Dim numeros = Function(col As BovinCollection) col.Select(Function(x) x.Numero.NumeroNational).OrderBy(Function(n) n).ToArray()
+
+        Assert.Equal({a}, numeros(BovinCollection.Load(chept, New DateOnly(2024, 1, 1), 24, Sexe.Femelle, TriState.True)))
+        Assert.Equal(5, BovinCollection.Load(chept, Nothing, Nothing, Sexe.NonDefini, TriState.UseDefault).Count)
+        Assert.Equal({d}, numeros(BovinCollection.LoadVeauxCBP(New Belterex.IdentifiantCheptel("FR", chept), New GallaTor.Objets.References.Annee(2023))))
+    End Sub
+
+    <Fact>
+    Public Sub BovinCollection_ChaqueFiltreSeulRetientSesAnimaux()
+        Db.Connecter()
+        Dim chept = Db.NouveauNumero(), jeune = Db.NouveauNumero(), male = Db.NouveauNumero(), sorti = Db.NouveauNumero()
+        Db.Ede("INSERT INTO belterex.BOV (CpBovin, NumBovin, Sexe, DtNaissance, DernRefGen) VALUES
+                ('FR', $1, 'F', current_date - 365, 'G1'), ('FR', $2, 'M', '2020-01-01', NULL), ('FR', $3, 'F', '2020-01-01', 'G1')", jeune, male, sorti)
+        Db.Ede("INSERT INTO belterex.MVT (CpBovin, Bovin, CpCheptel, Cheptel, TDentree, TDSortie, Sexe, TDNais) VALUES
+                ('FR', $1, 'FR', $4, current_date - 365, NULL, '2', current_date - 365), ('FR', $2, 'FR', $4, '2020-01-01', NULL, '1', '2020-01-01'),
+                ('FR', $3, 'FR', $4, '2020-01-01', '2022-01-01', '2', '2020-01-01')", jeune, male, sorti, chept)
+        Dim seul = Function(col As BovinCollection) Assert.Single(col).Numero.NumeroNational
+
+        Assert.Equal(male, seul(BovinCollection.Load(chept, Nothing, Nothing, Sexe.Male, TriState.UseDefault)))
+        Assert.Equal(male, seul(BovinCollection.Load(chept, Nothing, Nothing, Sexe.NonDefini, TriState.False)))
+        Assert.Equal(sorti, seul(BovinCollection.Load(chept, New DateOnly(2021, 1, 1), Nothing, Sexe.Femelle, TriState.UseDefault)))
+        Assert.Equal(2, BovinCollection.Load(chept, Nothing, 24, Sexe.NonDefini, TriState.UseDefault).Count)
+    End Sub
+
+    <Fact>
+    Public Sub BovinSIGEtBovinVosgienne_LisentLAnimalSaRechercheEtSesDernieresDates()
+        Db.Connecter()
+        Dim mere = Db.NouveauNumero(), chept = Db.NouveauNumero(), vosgienne = Db.NouveauNumero()
+        Db.Ede("INSERT INTO belterex.BOVIDE (COPAIP, NUNATI, SEXBOV, NOBOVI, DtNaissance, COPAMI, NUMEIP) VALUES
+                ('FR', $1, '2', 'SIG', '2018-02-03', NULL, NULL), ('FR', $2, '1', 'VEAU1', '2020-05-06', 'FR', $1), ('FR', $3, '2', 'VEAU2', '2022-08-09', 'FR', $1)",
+               mere, Db.NouveauNumero(), Db.NouveauNumero())
+        Db.Ede("INSERT INTO belterex.EVTREPRO (PaysBovin, Bovin, TypeEven, TDEven) VALUES ('FR', $1, 'IA', '2021-11-12'), ('FR', $1, 'IA', '2023-01-02')", mere)
+        Db.Ede("INSERT INTO belterex.MVT (CpBovin, Bovin, CpCheptel, Cheptel, TDentree, Sexe, TDNais) VALUES ('FR', $1, 'FR', $2, '2019-01-01', '2', '2018-02-03')", mere, chept)
+        Db.Ede("INSERT INTO belterex.RVG_BOVIDE (COPAIP, NUNATI, SEXBOV, NOBOVI, DANAIS, DtPremVelage) VALUES ('FR', $1, 'F', 'VOSGE', '2017-01-01', '2019-03-04')", vosgienne)
+        Db.Ede("INSERT INTO belterex.RVG_BOFIGE (COPAIP, NUNATI, DAFIGE) VALUES ('FR', $1, '2019-03-04'), ('FR', $1, '2022-09-10')", vosgienne)
+
+        Dim sig = BovinSIG.Load(New IdentifiantBovin("FR", mere))
+        Assert.Equal("SIG", sig.Nom)
+        Assert.Equal(Sexe.Femelle, sig.Sexe)
+        Assert.Equal(New DateOnly(2018, 2, 3), sig.DateNaissance)
+        Assert.Equal(New DateOnly(2020, 5, 6), sig.DatePremierVelage)
+        Assert.Equal(New DateOnly(2022, 8, 9), sig.DateDernierVelage)
+        Assert.Equal(New DateOnly(2023, 1, 2), sig.DateDerniereIA)
+        Assert.Equal(mere, Assert.Single(BovinSIGCollection.Load(chept, Nothing, Nothing, Sexe.Femelle, TriState.UseDefault)).Numero.NumeroNational)
+        Dim vosg = BovinVosgienne.Load(New IdentifiantBovin("FR", vosgienne))
+        Assert.Equal("VOSGE", vosg.Nom)
+        Assert.Equal(New DateOnly(2019, 3, 4), vosg.DatePremierVelage)
+        Assert.Equal(New DateOnly(2022, 9, 10), vosg.DateDernierVelage)
     End Sub
 
 End Class

@@ -73,7 +73,7 @@ Namespace GallaTor.Data.SqlServer
                 cmd.Parameters.Add(New NpgsqlParameter(name, If(p.Value, DBNull.Value)))
             Next
             If commandType = CommandType.StoredProcedure Then
-                cmd.CommandText = "SELECT * FROM " & commandText & "(" & String.Join(", ", names) & ")"
+                cmd.CommandText = "SELECT * FROM " & commandText.Trim() & "(" & String.Join(", ", names) & ")"
             Else
                 cmd.CommandText = commandText
             End If
