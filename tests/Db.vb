@@ -15,15 +15,17 @@ Friend Module Db
     Private ReadOnly _Verrou As New Object
 
     ''' <summary>
-    ''' Sets the context the workers read and puts in the test breeds T1 and T2 before any test
-    ''' can read the breed list, which is loaded once per process; call first in every test that
-    ''' reaches the database.
+    ''' Sets the context the workers read and puts in the test breeds T1 and T2 and the entry and
+    ''' exit causes before any test can read those lists, which are loaded once per process; call
+    ''' first in every test that reaches the database.
     ''' </summary>
     Friend Sub Connecter()
         SyncLock _Verrou
             If Lordaren.Elevage.Objets.Contexte IsNot Nothing Then Return
             Ede("INSERT INTO ref.V_RACE (CORABO, LIBELO, DUGEST, TYRACE, TypeProduction) VALUES
                  ('T1', 'Race T1', 283, 'V', 1), ('T2', 'Race T2', 280, 'L', 2) ON CONFLICT DO NOTHING")
+            Ede("INSERT INTO belterex.RFSIPG_CauseEntree VALUES ('A', 'Achat'), ('N', 'Naissance') ON CONFLICT DO NOTHING;
+                 INSERT INTO belterex.RFSIPG_CauseSortie VALUES ('B', 'Boucherie'), ('V', 'Vente') ON CONFLICT DO NOTHING")
             Lordaren.Elevage.Objets.Contexte = New Lordaren.Elevage.Objets.ContexteExecution(Serveur)
         End SyncLock
     End Sub
