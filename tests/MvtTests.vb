@@ -37,6 +37,47 @@ Public Class MvtTests
         Assert.Equal(New DateOnly(2099, 12, 31), Mvt.DateChargementFichier)
     End Sub
 
+    ''' <summary>A herd as a caller gets it: its TIERS row in InterServices, then Cheptel.Load.</summary>
+    Private Shared Function NouveauCheptel() As Cheptel
+        Dim num = Db.NouveauNumero()
+        Db.Executer("InterServices", "INSERT INTO dbo.TIERS (TypeTiers, CpTiers, NumeroTiers, NumDetenteur, DateDebutActivite) VALUES (1, 'FR', $1, $1, '2015-01-01')", num)
+        Return Cheptel.Load(New IdentifiantCheptel("FR", num))
+    End Function
+
+    Private Shared Function InsererStats(chept As Cheptel) As String()
+        Dim a = Db.NouveauNumero(), b = Db.NouveauNumero(), c = Db.NouveauNumero()
+        Db.Ede("INSERT INTO belterex.MVT (CpBovin, Bovin, CpCheptel, Cheptel, TDentree, CauseE, Delai_Entr, TDSortie, CauseS, Delai_Sort, Sexe, TDNais) VALUES
+                ('FR', $1, 'FR', $4, '2023-02-01', 'A', 10, '2023-06-01', 'B', 2, '2', '2020-01-01'), ('FR', $2, 'FR', $4, '2023-03-01', 'N', 0, NULL, NULL, NULL, '2', '2023-03-01'),
+                ('FR', $3, 'FR', $4, '2022-01-01', 'A', 30, '2023-04-01', 'V', 9, '1', '2021-01-01')", a, b, c, chept.NumeroCheptel.Numero)
+        Return {a, b, c}
+    End Function
+
+    <Fact>
+    Public Sub Statistiques_EntreesEtSortiesDeLaPeriode()
+        Db.Connecter()
+        Dim chept = NouveauCheptel()
+        Dim n = InsererStats(chept)
+        Dim debut As New DateOnly(2023, 1, 1), fin As New DateOnly(2023, 12, 31)
+
+        Assert.Equal({n(0), n(1)}.OrderBy(Function(x) x), Numeros(MvtCollection.LoadFromCheptelStatsEntrees(chept, debut, fin, 0)))
+        Assert.Equal({n(0), n(2)}.OrderBy(Function(x) x), Numeros(MvtCollection.LoadFromCheptelStatsSorties(chept, debut, fin, 0)))
+    End Sub
+
+    <Fact>
+    Public Sub Statistiques_DelaiMinimumCauseEtDatesRequises()
+        Db.Connecter()
+        Dim chept = NouveauCheptel()
+        Dim n = InsererStats(chept)
+        Dim debut As New DateOnly(2023, 1, 1), fin As New DateOnly(2023, 12, 31)
+
+        Assert.Equal({n(0)}, Numeros(MvtCollection.LoadFromCheptelStatsEntrees(chept, debut, fin, 5)))
+        Assert.Equal({n(1)}, Numeros(MvtCollection.LoadFromCheptelStatsEntrees(chept, debut, fin, 0, CauseEntree.GetCauseEntree("N"))))
+        Assert.Equal({n(2)}, Numeros(MvtCollection.LoadFromCheptelStatsSorties(chept, debut, fin, 5)))
+        Assert.Equal({n(0)}, Numeros(MvtCollection.LoadFromCheptelStatsSorties(chept, debut, fin, 0, CauseSortie.GetCauseSortie("B"))))
+        Assert.Throws(Of ArgumentNullException)(Function() MvtCollection.LoadFromCheptelStatsEntrees(chept, Nothing, fin, 0))
+        Assert.Throws(Of ArgumentNullException)(Function() MvtCollection.LoadFromCheptelStatsSorties(chept, debut, Nothing, 0))
+    End Sub
+
     <Fact>
     Public Sub GroupeAge_VachesDuTypeDeProductionDansLesBornesDAge()
         Db.Connecter()
