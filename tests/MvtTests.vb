@@ -95,13 +95,18 @@ Public Class MvtTests
     End Sub
 
     <Fact>
-    Public Sub Causes_LibellesEtCodesInconnus()
+    Public Sub Causes_LibellesCodesInconnusEtRelecture()
         Db.Connecter()
         Assert.Equal("Naissance", CauseEntree.GetCauseEntree("N").Libelle)
         Assert.True(CauseEntree.CauseEntreeExists("A"))
         Assert.Null(CauseEntree.GetCauseEntree("ZZ"))
         Assert.Equal("Boucherie", CauseSortie.GetCauseSortie("B").Libelle)
         Assert.False(CauseSortie.CauseSortieExists("ZZ"))
+        Dim achat = CauseEntree.GetCauseEntree("A"), vente = CauseSortie.GetCauseSortie("V")
+        achat.Reload()
+        vente.Reload()
+        Assert.Equal("A (Achat)", achat.IdentiteEntiteMetier)
+        Assert.Equal("V (Vente)", vente.IdentiteEntiteMetier)
     End Sub
 
     <Fact>

@@ -435,7 +435,7 @@ Namespace Belterex
             ' The flag is captured first. The 0 only keeps ageMinMois.Value from throwing below.
             If Not ageMinMois.HasValue Then ageMinMois = 0
             Dim testSexe As Boolean = (sexe <> Sexe.NonDefini)
-            ' TriState.Nothing means no filter on the genetic reference; hasRefGen then stays
+            ' TriState.UseDefault means no filter on the genetic reference; hasRefGen then stays
             ' False.
             Dim testHasRefGen As Boolean = (withRefGen <> GallaTor.Objets.Core.TriState.UseDefault)
             Dim hasRefGen As Boolean
