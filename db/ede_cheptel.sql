@@ -335,53 +335,7 @@ $$;
 
 -- ===================================================================== Cattle movements on a herd (Mvt.vb, EffectifBovinPresent.vb, Cheptel.vb)
 
--- Copied, identical, from db/ede.sql of the cattle group (#6), which owns them.
-CREATE TABLE belterex.MVT (
-    CpBovin           varchar   NOT NULL,
-    Bovin             varchar   NOT NULL,
-    CpCheptel         varchar   NOT NULL,
-    Cheptel           varchar   NOT NULL,
-    TDentree          timestamp NOT NULL,
-    CauseE            varchar,
-    TDSortie          timestamp,
-    CauseS            varchar,
-    CoordVend         varchar,
-    CpVend            varchar,
-    NumVend           varchar,
-    CoordAch          varchar,
-    CpAch             varchar,
-    NumAch            varchar,
-    Race              varchar,
-    Sexe              varchar   NOT NULL,
-    TDNais            timestamp NOT NULL,
-    FouMvtInt         integer,
-    FouMvtSor         integer,
-    TDatMvtInt        timestamp,
-    TDatMvtSor        timestamp,
-    NumTrav           varchar,
-    TDNotEnt          timestamp,
-    TDNotSor          timestamp,
-    Delai_Entr        integer,
-    Delai_Sort        integer,
-    Semaine_SaisiEntr varchar,
-    Semaine_SaisiSort varchar,
-    Mois_SaisiEntr    varchar,
-    Mois_SaisiSort    varchar,
-    Mois_ReelEntr     varchar,
-    Mois_ReelSort     varchar,
-    DtPremVelage      timestamp,
-    PRIMARY KEY (CpBovin, Bovin, CpCheptel, Cheptel, TDentree)
-);
-
--- Animals present in the herd at the date: entered on or before it, not gone out by then.
-CREATE FUNCTION belterex.sp_getcol_MVT_dtrech(CpCheptel text, Cheptel text, DtRecherche date)
-RETURNS SETOF belterex.MVT LANGUAGE sql STABLE AS $$
-    SELECT * FROM belterex.MVT m
-    WHERE m.CpCheptel = sp_getcol_MVT_dtrech.CpCheptel AND m.Cheptel = sp_getcol_MVT_dtrech.Cheptel
-      AND m.TDentree <= sp_getcol_MVT_dtrech.DtRecherche
-      AND (m.TDSortie IS NULL OR m.TDSortie > sp_getcol_MVT_dtrech.DtRecherche)
-    ORDER BY m.TDentree, m.Bovin;
-$$;
+-- belterex.MVT and sp_getcol_MVT_dtrech are in db/ede.sql.
 
 -- The herd's latest exit date; null when no animal ever left it.
 CREATE FUNCTION belterex.sp_getmax_MVT_DtSortieCheptel(CpCheptel text, Cheptel text)
