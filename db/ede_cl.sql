@@ -40,8 +40,8 @@ CREATE TABLE belterex.CL_ACTIVITE (
     Note2                varchar,
     Validation           varchar,
     Km                   smallint,
-    HeureDebut           time,
-    HeureFin             time,
+    HeureDebut           timestamp,
+    HeureFin             timestamp,
     Vehicule             varchar,
     UL                   varchar,
     Nb                   smallint,
@@ -324,4 +324,21 @@ RETURNS SETOF belterex.CL_OPTABO LANGUAGE sql STABLE AS $$
     SELECT * FROM belterex.CL_OPTABO o
     WHERE o.COPACH = sp_getcol_CL_OPTABO_Cheptel.COPACH AND o.NUCHEP = sp_getcol_CL_OPTABO_Cheptel.NUCHEP
     ORDER BY o.OPTSER, o.DADEAD;
+$$;
+
+
+-- ===================================================================== Copied from ede_ref.sql (issue #10), which owns it: keep one copy at merge
+
+CREATE TABLE belterex.REF_BELTEREX_DIVERS (
+    CodeRef varchar NOT NULL,
+    ValRef  varchar NOT NULL,
+    LibRef  varchar,
+    Ordre   integer,
+    PRIMARY KEY (CodeRef, ValRef)
+);
+
+CREATE FUNCTION belterex.sp_getcol_REF_BELTEREX_DIVERS(CodeRef text)
+RETURNS SETOF belterex.REF_BELTEREX_DIVERS LANGUAGE sql STABLE AS $$
+    SELECT * FROM belterex.REF_BELTEREX_DIVERS r
+    WHERE r.CodeRef = sp_getcol_REF_BELTEREX_DIVERS.CodeRef ORDER BY r.Ordre, r.ValRef;
 $$;

@@ -15,15 +15,17 @@ Friend Module Db
     Private ReadOnly _Verrou As New Object
 
     ''' <summary>
-    ''' Sets the context the workers read and puts in the test breeds T1 and T2 before any test
-    ''' can read the breed list, which is loaded once per process; call first in every test that
-    ''' reaches the database.
+    ''' Sets the context the workers read and puts in the test breeds T1 and T2 and the CL sector
+    ''' T01 before any test can read the breed or sector list, each loaded once per process; call
+    ''' first in every test that reaches the database.
     ''' </summary>
     Friend Sub Connecter()
         SyncLock _Verrou
             If Lordaren.Elevage.Objets.Contexte IsNot Nothing Then Return
             Ede("INSERT INTO ref.V_RACE (CORABO, LIBELO, DUGEST, TYRACE, TypeProduction) VALUES
                  ('T1', 'Race T1', 283, 'V', 1), ('T2', 'Race T2', 280, 'L', 2) ON CONFLICT DO NOTHING")
+            Ede("INSERT INTO ref.CL_SECTEUR (Secteur, Controleur, NomControleur, Nom, Prenom) VALUES
+                 ('T01', '67T01', 'DURAND P', 'Durand', 'Paul') ON CONFLICT DO NOTHING")
             Lordaren.Elevage.Objets.Contexte = New Lordaren.Elevage.Objets.ContexteExecution(Serveur)
         End SyncLock
     End Sub

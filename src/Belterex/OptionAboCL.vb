@@ -158,6 +158,7 @@ Namespace Belterex
             ' reference data current at load time. They are not refreshed afterwards, so a label
             ' changed later shows only after the options are loaded again.
             ArgumentNullException.ThrowIfNull(dRow, NameOf(dRow))
+            MyBase.FillEntityFromDataRow(dRow, rowPosition)
             ' Numéro du cheptel
             _NumeroCheptel = New IdentifiantCheptel(dRow("COPACH").ToString, dRow("NUCHEP").ToString)
             ' Code du service

@@ -1,0 +1,176 @@
+Imports Lordaren.Elevage.Objets.Belterex
+Imports Lordaren.Elevage.Objets.Belterex.DictionarySpecialized
+Imports Lordaren.Elevage.UI
+Imports Xunit
+
+''' <summary>
+''' Milk recording (CL). The sector T01 (agent 67T01) is put in by Db.Connecter, before the sector
+''' list is read once per process; herd numbers start with 67 as department numbers do.
+''' </summary>
+Public Class CLTests
+
+    Private Shared Function NouveauCheptel() As IdentifiantCheptel
+        Return New IdentifiantCheptel("FR", "67" & Db.NouveauNumero().Substring(0, 6))
+    End Function
+
+    Private Shared Function D(annee As Integer, mois As Integer, jour As Integer) As DateOnly
+        Return New DateOnly(annee, mois, jour)
+    End Function
+
+    <Fact>
+    Public Sub Secteur_GetSecteurEtSecteurExists()
+        Db.Connecter()
+        Dim sect = Secteur.GetSecteur("T01 ")
+        Assert.Equal("67T01", sect.NumeroControleur)
+        Assert.Equal("DURAND P", sect.NomControleur)
+        Assert.Equal("DURAND Paul", sect.NomControleurComplet)
+        Assert.True(Secteur.SecteurExists("T01"))
+        Assert.False(Secteur.SecteurExists("ZZZ"))
+        Assert.False(Secteur.SecteurExists(""))
+        Assert.Null(Secteur.GetSecteur("ZZZ"))
+    End Sub
+
+    <Fact>
+    Public Sub ActiviteCL_ParIdEtListesDuSecteur()
+        Db.Connecter()
+        Dim id = Random.Shared.Next(1, Integer.MaxValue - 3), ch = NouveauCheptel()
+        Db.Ede("INSERT INTO belterex.CL_ACTIVITE (IdActivite, Controleur, Type, Date, HeureDebut, Km, UL, Cheptel, Annee, Mois, AnneeMois, OrdreDeMission)
+                VALUES ($1, '67T01', 'A2', '2024-03-05', '2024-03-05 08:30', 42, $2 || '01', $2, 2024, 3, '202403', true),
+                       ($1 + 1, '67T01', 'A4', '2024-03-20', NULL, NULL, NULL, NULL, 2024, 3, '202403', false),
+                       ($1 + 2, '67T01', 'A2', '2024-04-02', NULL, NULL, NULL, NULL, 2024, 4, '202404', false)",
+               id, ch.Numero)
+        Dim sect = Secteur.GetSecteur("T01")
+        Dim ids = Function(col As ActiviteCLCollection) col.Select(Function(a) a.IdActivite - id).Where(Function(n) n >= 0 AndAlso n < 3).ToArray()
+
+        Dim act = ActiviteCL.Load(id)
+        Assert.Equal("T01", act.NumeroSecteur)
+        Assert.Equal("DURAND P", act.NomControleur)
+        Assert.Equal("DURAND Paul", act.NomControleurComplet)
+        Assert.Equal(D(2024, 3, 5), act.DateActivite)
+        Assert.Equal(New TimeOnly(8, 30), act.HeureDebut)
+        Assert.Equal(42S, act.KM)
+        Assert.Equal(3S, act.Mois)
+        Assert.True(act.OrdreMission)
+        Assert.Equal(ch.Numero, act.NumeroCheptel.Numero)
+        Assert.Equal({0, 1, 2}, ids(ActiviteCLCollection.Load(sect)))
+        Assert.Equal({0, 1}, ids(ActiviteCLCollection.Load(sect, D(2024, 3, 1), D(2024, 3, 31))))
+        Assert.Equal({0, 2}, ids(ActiviteCLCollection.Load(sect, D(2024, 3, 5), D(2024, 4, 2), "A2")))
+        Assert.Equal({0, 1}, ids(ActiviteCLCollection.Load(sect, "202403")))
+        Assert.Equal({1}, ids(ActiviteCLCollection.Load(sect, "202403", "A4")))
+        Assert.Null(ActiviteCL.Load(id + 1).UniteLaitiere)
+        Assert.Null(ActiviteCL.Load(id + 1).Cheptel)
+        Assert.Throws(Of ArgumentNullException)(Function() ActiviteCLCollection.Load(sect, Nothing, D(2024, 1, 1)))
+    End Sub
+
+    <Fact>
+    Public Sub TauxActiviteAgentCL_ParCleDateEtListes()
+        Db.Connecter()
+        Dim ocl = Db.NouveauNumero(), sect = Secteur.GetSecteur("T01")
+        Db.Ede("INSERT INTO belterex.CL_RFTXACTI (NUMOCL, NAGENT, DATEDEB, DATEFIN, TXACTI) VALUES
+                ($1, '67T01', '2023-01-01', '2023-12-31', 80), ($1, '67T01', '2024-01-01', NULL, 50), ($1, '9999', '2024-01-01', NULL, 100)", ocl)
+
+        Dim taux = TauxActiviteAgentCL.Load(ocl, sect, D(2023, 1, 1))
+        Assert.Equal(0.8, taux.TauxActivite, 6)
+        Assert.Equal("T01", taux.NumeroSecteur)
+        Assert.Equal("DURAND P", taux.NomControleur)
+        Assert.Equal(D(2023, 12, 31), taux.DateFin)
+        Assert.Equal(0.5, TauxActiviteAgentCL.LoadDateRech(ocl, sect, D(2024, 6, 1)).TauxActivite, 6)
+        Assert.Equal(0.8, TauxActiviteAgentCL.LoadDateRech(ocl, sect, D(2023, 12, 31)).TauxActivite, 6)
+        Assert.Null(TauxActiviteAgentCL.LoadDateRech(ocl, sect, D(2022, 1, 1)))
+        Assert.Null(TauxActiviteAgentCL.Load(ocl, sect, D(2023, 1, 2)))
+        Assert.Equal(3, TauxActiviteAgentCLCollection.Load().Where(Function(t) t.NumeroOcl = ocl).Count())
+        Assert.Equal(3, TauxActiviteAgentCLCollection.Load(ocl).Count)
+        Assert.Equal("", TauxActiviteAgentCLCollection.Load(ocl, D(2024, 2, 1)).Single(Function(t) t.NumeroControleur = "9999").NumeroSecteur)
+        Assert.Equal(2, TauxActiviteAgentCLCollection.Load(sect).Where(Function(t) t.NumeroOcl = ocl).Count())
+    End Sub
+
+    <Fact>
+    Public Sub ContratConseilCL_ALaDateEtHistorique()
+        Db.Connecter()
+        Dim ch = NouveauCheptel()
+        Db.Ede("INSERT INTO belterex.CL_HIS_ADHCL (UL, Cheptel, CodTypAdh, LibTypAdh, DaDeb, DaFin) VALUES
+                ($1 || '01', $1, 'ELITE+11', 'Elite plus', '2020-01-01', '2021-12-31'), ($1 || '01', $1, 'PRO 9', NULL, '2022-01-01', NULL)", ch.Numero)
+
+        Dim c = ContratConseilCL.Load(ch, D(2021, 6, 1))
+        Assert.Equal(ch.Numero & "01", c.NumeroUL)
+        Assert.Equal(TypageConseilCL.ElitePlus11, c.TypeConseilCL)
+        Assert.Equal("Élite Plus 11", c.LibelleTypeConseilCL)
+        Assert.Equal(TypageConseilCL.Elite, c.TypeConseilCLSimplifie)
+        Assert.Equal("Élite", c.LibelleTypeConseilCLSimplifie)
+        Assert.Equal("Elite plus", c.LibelleTypeAdhesion)
+        Assert.True(c.ContratClos)
+        Assert.Equal(GallaTor.Objets.References.Departement.OBasRhin, c.Departement)
+        Assert.Null(ContratConseilCL.Load(ch, D(2019, 1, 1)))
+        Assert.Equal(2, ContratConseilCLCollection.Load(ch).Count)
+        Dim recent = ContratConseilCLCollection.Load(ch, D(2022, 6, 1), D(2023, 1, 1)).Single()
+        Assert.Equal(TypageConseilCL.Pro, recent.TypeConseilCLSimplifie)
+        Assert.False(recent.ContratClos)
+        Assert.Equal("", recent.LibelleTypeAdhesion)
+    End Sub
+
+    <Fact>
+    Public Sub ContratCpb_ParCleEtContratsDuCheptel()
+        Db.Connecter()
+        Dim ch = NouveauCheptel()
+        Db.Ede("INSERT INTO belterex.ECB (CpCheptel, Cheptel, TDDebCon, CodeRace, TypeContrat, TypeProg, TDFinCon) VALUES
+                ('FR', $1, '2020-02-01', '66', 'C', ' P1 ', '2021-01-31'), ('FR', $1, '2021-02-01', '66', 'C', NULL, NULL)", ch.Numero)
+
+        Dim c = ContratCpb.Load(ch, D(2020, 2, 1), "66", "C")
+        Assert.Equal("P1", c.TypeProg)
+        Assert.Equal(D(2021, 1, 31), c.DateFinContrat)
+        Assert.True(c.ContratClos)
+        Assert.Null(ContratCpb.Load(ch, D(2020, 2, 1), "66", "X"))
+        Assert.Equal(2, ContratCpbCollection.Load(ch).Count)
+        Dim actif = ContratCpbCollection.LoadActif(ch).Single()
+        Assert.Equal(D(2021, 2, 1), actif.DateDebutContrat)
+        Assert.Equal("", actif.CodeCps)
+    End Sub
+
+    <Fact>
+    Public Sub OptionAboCL_ToutesALaDateSurUnePeriode()
+        Db.Connecter()
+        Dim ch = NouveauCheptel()
+        Db.Ede("INSERT INTO belterex.REF_BELTEREX_DIVERS (CodeRef, ValRef, LibRef) VALUES ('SERECE', 'TS', 'Test service') ON CONFLICT DO NOTHING")
+        ServiceEcelDictionary.NewInstance().ReloadFromDatabase()
+        Db.Ede("INSERT INTO belterex.CL_OPTABO (NUCHEP, OPTSER, DADEAD, DAFIAD, FERPIL, SECHCL, DCRE, DMAJ, COOC, COSI, COSU) VALUES
+                ($1, 'TS', '2020-01-01', '2020-12-31', 'O', 'T01', '2019-12-01 10:00', '2020-01-02', 'OC1', 'S1', true),
+                ($1, 'XX', '2021-01-01', NULL, NULL, NULL, '2020-12-01', '2020-12-01', NULL, NULL, false)", ch.Numero)
+
+        Dim o = OptionAboCLCollection.Load(ch, D(2020, 6, 1)).Single()
+        Assert.Equal("Test service", o.LibelleService)
+        Assert.Equal("DURAND P", o.LibelleNomAgentCL)
+        Assert.True(o.EstCetomir)
+        Assert.True(o.FermePilote)
+        Assert.Equal(#2019-12-01 10:00#, o.DateCreationSig)
+        Assert.Equal(#2020-01-02#, o.DateMiseAJourSig)
+        Assert.Equal("OC1", o.CodeOrganismeCollecteurSig)
+        Assert.Equal("S1", o.CodeSiteSig)
+        Assert.True(o.CodeSuppressionSig)
+        Dim tout = OptionAboCLCollection.Load(ch)
+        Assert.Equal(2, tout.Count)
+        Assert.Equal("N/A", tout(1).LibelleService)
+        Assert.Equal("N/A", tout(1).LibelleNomAgentCL)
+        Assert.Equal("", tout(1).LibelleDateFinAbonnement)
+        Assert.Equal("XX", OptionAboCLCollection.Load(ch, D(2021, 1, 1), D(2030, 1, 1)).Single().CodeService)
+    End Sub
+
+    <Fact>
+    Public Sub ListesDeChoix_ChaqueValeurAvecSonLibelle()
+        Dim conseil As New TypageConseilCLComboItemCollection, pesee As New TypageProtocolePeseeCLComboItemCollection, sexes As New SexeComboItemCollection
+        For Each kv In New TypeConseilCLDictionary
+            conseil.Add(kv.Key, kv.Value)
+        Next
+        For Each kv In New TypeProtocolePeseeCLDictionary
+            pesee.Add(kv.Key, kv.Value)
+        Next
+        sexes.Add(Sexe.Male, "Mâle")
+        sexes.Add(Sexe.Femelle, "Femelle")
+
+        Assert.Equal([Enum].GetValues(Of TypageConseilCL)(), conseil.Select(Function(i) i.Id))
+        Assert.Equal([Enum].GetValues(Of TypageProtocolePeseeCL)(), pesee.Select(Function(i) i.Id))
+        Assert.Equal("A6 Tru-Test", pesee.Single(Function(i) i.Id = TypageProtocolePeseeCL.A6TruTest).Description)
+        Assert.Equal("Forfait 40 h", conseil(28).ToString())
+        Assert.Equal({"Mâle", "Femelle"}, sexes.Select(Function(i) i.Description))
+    End Sub
+
+End Class
