@@ -342,3 +342,53 @@ RETURNS SETOF belterex.REF_BELTEREX_DIVERS LANGUAGE sql STABLE AS $$
     SELECT * FROM belterex.REF_BELTEREX_DIVERS r
     WHERE r.CodeRef = sp_getcol_REF_BELTEREX_DIVERS.CodeRef ORDER BY r.Ordre, r.ValRef;
 $$;
+
+
+-- ===================================================================== Copied, identical, from ede_cheptel.sql (issue #7), which owns it: keep one copy at merge
+
+CREATE TABLE belterex.CHS (
+    CpCheptel varchar NOT NULL,
+    Cheptel   varchar NOT NULL,
+    AdhHCP boolean NOT NULL DEFAULT false, AdhCCBV boolean NOT NULL DEFAULT false, AdhFil boolean NOT NULL DEFAULT false,
+    AdhCIA boolean NOT NULL DEFAULT false, AdhGDS boolean NOT NULL DEFAULT false, AdhCL boolean NOT NULL DEFAULT false,
+    AtelEngr boolean NOT NULL DEFAULT false, ProdComm boolean NOT NULL DEFAULT false, ProdEmb boolean NOT NULL DEFAULT false,
+    GenVia boolean NOT NULL DEFAULT false, GenLai boolean NOT NULL DEFAULT false, ProdRepro boolean NOT NULL DEFAULT false,
+    NaisEngr boolean NOT NULL DEFAULT false, VacLai boolean NOT NULL DEFAULT false, VeauSSMer boolean NOT NULL DEFAULT false,
+    VeauSev boolean NOT NULL DEFAULT false, BovPens boolean NOT NULL DEFAULT false, VeauBouc boolean NOT NULL DEFAULT false,
+    NaisBrout boolean NOT NULL DEFAULT false, CaprinLai boolean NOT NULL DEFAULT false, CaprinVia boolean NOT NULL DEFAULT false,
+    OvinLai boolean NOT NULL DEFAULT false, OvinVia boolean NOT NULL DEFAULT false, Chevaux boolean NOT NULL DEFAULT false,
+    AviCuni boolean NOT NULL DEFAULT false, Apicult boolean NOT NULL DEFAULT false, Piscicult boolean NOT NULL DEFAULT false,
+    FlagDAB boolean NOT NULL DEFAULT false, Habilit boolean NOT NULL DEFAULT false, PorcEngr boolean NOT NULL DEFAULT false,
+    PorcNaisEng boolean NOT NULL DEFAULT false, PorcNais boolean NOT NULL DEFAULT false, CodEdiRecap boolean NOT NULL DEFAULT false,
+    GrBovins boolean NOT NULL DEFAULT false, GrOvins boolean NOT NULL DEFAULT false, GrCaprins boolean NOT NULL DEFAULT false,
+    GrPorcins boolean NOT NULL DEFAULT false, GrVolailleLapin boolean NOT NULL DEFAULT false,
+    GrPisciculture boolean NOT NULL DEFAULT false, GrApiculture boolean NOT NULL DEFAULT false,
+    GrEquins boolean NOT NULL DEFAULT false, HabilR2 boolean NOT NULL DEFAULT false,
+    Agenthabit varchar, TypeRecap varchar, LambX varchar, LambY varchar, LambRef varchar, TypExp varchar,
+    GrpV varchar, Categorie varchar, DerNumFolEdi integer, DerNumFolSai integer,
+    TDaAniListe timestamp, TDaDerEdiListe timestamp, TDaAniLivBov timestamp, TDaDerEdiLivBov timestamp,
+    TDContratDet timestamp, Electro varchar, TDContratCPB timestamp, FabR2 varchar, FabN98 varchar, TDElectro timestamp,
+    PRIMARY KEY (CpCheptel, Cheptel)
+);
+
+CREATE FUNCTION belterex.sp_get_CHS(CpCheptel text, Cheptel text)
+RETURNS SETOF belterex.CHS LANGUAGE sql STABLE AS $$
+    SELECT * FROM belterex.CHS c WHERE c.CpCheptel = sp_get_CHS.CpCheptel AND c.Cheptel = sp_get_CHS.Cheptel;
+$$;
+
+CREATE TABLE belterex.CL_UL (
+    CpUL        varchar NOT NULL,
+    UL          varchar NOT NULL,
+    Cheptel     varchar NOT NULL,
+    SectCL      varchar,
+    CodeClef    boolean,
+    DtCessation timestamp,
+    PRIMARY KEY (CpUL, UL)
+);
+
+-- The herd's unit: the one still active, else the one ceased last.
+CREATE FUNCTION belterex.sp_get_CL_UL_Cheptel(Cheptel text)
+RETURNS SETOF belterex.CL_UL LANGUAGE sql STABLE AS $$
+    SELECT * FROM belterex.CL_UL u WHERE u.Cheptel = sp_get_CL_UL_Cheptel.Cheptel
+    ORDER BY u.DtCessation DESC NULLS FIRST LIMIT 1;
+$$;

@@ -13,6 +13,12 @@ Public Class CLTests
         Return New IdentifiantCheptel("FR", "67" & Db.NouveauNumero().Substring(0, 6))
     End Function
 
+    ''' <summary>The herd in InterServices' TIERS and its active dairy unit (herd number and 01) in sector T01.</summary>
+    Private Shared Sub InsererCheptelEtUL(ch As IdentifiantCheptel, clef As Boolean)
+        Db.Executer("InterServices", "INSERT INTO dbo.TIERS (TypeTiers, CpTiers, NumeroTiers, NumDetenteur, DateDebutActivite) VALUES (1, 'FR', $1, $1, '2000-01-01')", ch.Numero)
+        Db.Ede("INSERT INTO belterex.CL_UL (CpUL, UL, Cheptel, SectCL, CodeClef) VALUES ('FR', $1 || '01', $1, 'T01', $2)", ch.Numero, clef)
+    End Sub
+
     Private Shared Function D(annee As Integer, mois As Integer, jour As Integer) As DateOnly
         Return New DateOnly(annee, mois, jour)
     End Function
@@ -34,6 +40,7 @@ Public Class CLTests
     Public Sub ActiviteCL_ParIdEtListesDuSecteur()
         Db.Connecter()
         Dim id = Random.Shared.Next(1, Integer.MaxValue - 3), ch = NouveauCheptel()
+        InsererCheptelEtUL(ch, False)
         Db.Ede("INSERT INTO belterex.CL_ACTIVITE (IdActivite, Controleur, Type, Date, HeureDebut, Km, UL, Cheptel, Annee, Mois, AnneeMois, OrdreDeMission)
                 VALUES ($1, '67T01', 'A2', '2024-03-05', '2024-03-05 08:30', 42, $2 || '01', $2, 2024, 3, '202403', true),
                        ($1 + 1, '67T01', 'A4', '2024-03-20', NULL, NULL, NULL, NULL, 2024, 3, '202403', false),
@@ -51,7 +58,8 @@ Public Class CLTests
         Assert.Equal(42S, act.KM)
         Assert.Equal(3S, act.Mois)
         Assert.True(act.OrdreMission)
-        Assert.Equal(ch.Numero, act.NumeroCheptel.Numero)
+        Assert.Equal(ch.Numero & "01", act.UniteLaitiere.NumeroUL)
+        Assert.Equal(ch.Numero, act.Cheptel.NumeroCheptel.Numero)
         Assert.Equal({0, 1, 2}, ids(ActiviteCLCollection.Load(sect)))
         Assert.Equal({0, 1}, ids(ActiviteCLCollection.Load(sect, D(2024, 3, 1), D(2024, 3, 31))))
         Assert.Equal({0, 2}, ids(ActiviteCLCollection.Load(sect, D(2024, 3, 5), D(2024, 4, 2), "A2")))
@@ -109,13 +117,58 @@ Public Class CLTests
     End Sub
 
     <Fact>
+    Public Sub ContratPeseeCL_ALaDateEtContratsDuCheptel()
+        Db.Connecter()
+        Dim ch = NouveauCheptel()
+        InsererCheptelEtUL(ch, True)
+        Db.Ede("INSERT INTO belterex.CL_CONTRAT (UL, Cheptel, AdhCLDeb, AdhCLFin, CodRespMesur, CodRobTrai, FRPACL, LibRobTrai, CodPreRobTrai, SectCL) VALUES
+                ($1 || '01', $1, '2020-01-01', '2021-12-31', 'A', 'R', '9 ', 'Robot', true, 'T01'), ($1 || '01', $1, '2022-01-01', NULL, 'C', 'Z', '11', NULL, false, NULL)", ch.Numero)
+
+        Dim c = ContratPeseeCL.Load(ch, D(2021, 1, 1))
+        Assert.Equal(TypageProtocolePeseeCL.AR9, c.TypeProtocolePeseeCL)
+        Assert.Equal("AR9", c.LibelleTypeProtocolePeseeCL)
+        Assert.Equal("Robot", c.LibelleNombreTraiteObserve)
+        Assert.True(c.PresenceRobot)
+        Assert.True(c.ContratClos)
+        Assert.Null(ContratPeseeCL.Load(ch, D(2019, 1, 1)))
+        Dim contrats = Cheptel.Load(ch).ContratsCL
+        Assert.Equal(2, contrats.Count)
+        Assert.Equal("CZ11 Compteur", contrats(0).LibelleTypeProtocolePeseeCL)
+        Assert.Equal("", contrats(0).Secteur)
+        Assert.False(contrats(0).ContratClos)
+    End Sub
+
+    <Fact>
+    Public Sub ContratCLSig_ALaDateEtListeDuCheptel()
+        Db.Connecter()
+        Dim ch = NouveauCheptel()
+        Db.Ede("INSERT INTO belterex.ULTYCO (NUMEUL, Cheptel, Departement, DACOCL, DAFICL, REMESU, TROBCL, FRPACL, PRROTR, SECHCL, COSICO) VALUES
+                ($1 || '01', $1, '68', '2020-01-01', '2021-12-31', 'B', 'R', '11', false, NULL, false), ($1 || '01', $1, '67', '2022-01-01', NULL, 'C', 'Z', ' 11 ', true, 'T01', true)", ch.Numero)
+
+        Dim c = ContratCLSig.Load(ch, D(2023, 1, 1))
+        Assert.Equal(TypageProtocolePeseeCL.CZ11Lacto, c.TypeContratCL)
+        Assert.Equal("CZ11 Lactocorder", c.LibelleTypeContratCL)
+        Assert.Equal(GallaTor.Objets.References.Departement.OBasRhin, c.Departement)
+        Assert.True(c.EstSituationCourante)
+        Assert.False(c.ContratClos)
+        Assert.Null(ContratCLSig.Load(ch, D(2019, 1, 1)))
+        Dim ancien = ContratCLSigCollection.Load(ch)(1)
+        Assert.Equal(TypageProtocolePeseeCL.BR11, ancien.TypeContratCL)
+        Assert.Equal(GallaTor.Objets.References.Departement.OHautRhin, ancien.Departement)
+        Assert.True(ancien.ContratClos)
+    End Sub
+
+    <Fact>
     Public Sub ContratCpb_ParCleEtContratsDuCheptel()
         Db.Connecter()
         Dim ch = NouveauCheptel()
         Db.Ede("INSERT INTO belterex.ECB (CpCheptel, Cheptel, TDDebCon, CodeRace, TypeContrat, TypeProg, TDFinCon) VALUES
                 ('FR', $1, '2020-02-01', '66', 'C', ' P1 ', '2021-01-31'), ('FR', $1, '2021-02-01', '66', 'C', NULL, NULL)", ch.Numero)
 
+        Db.Ede("INSERT INTO belterex.CHS (CpCheptel, Cheptel, TDContratCPB) VALUES ('FR', $1, '2019-12-15')", ch.Numero)
+
         Dim c = ContratCpb.Load(ch, D(2020, 2, 1), "66", "C")
+        Assert.Equal(D(2019, 12, 15), c.DateSignatureContratCpb)
         Assert.Equal("P1", c.TypeProg)
         Assert.Equal(D(2021, 1, 31), c.DateFinContrat)
         Assert.True(c.ContratClos)
