@@ -34,6 +34,10 @@ Public Class CLTests
         Assert.False(Secteur.SecteurExists("ZZZ"))
         Assert.False(Secteur.SecteurExists(""))
         Assert.Null(Secteur.GetSecteur("ZZZ"))
+        Dim ch = NouveauCheptel()
+        InsererCheptelEtUL(ch, False)
+        Assert.Equal("DURAND Paul", UniteLaitiere.Load(ch).NomControleurComplet)
+        Assert.Equal("T01", Cheptel.Load(ch).SecteurCL)
     End Sub
 
     <Fact>
