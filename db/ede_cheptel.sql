@@ -205,25 +205,7 @@ RETURNS SETOF belterex.CL_UL LANGUAGE sql STABLE AS $$
     ORDER BY u.DtCessation DESC NULLS FIRST LIMIT 1;
 $$;
 
--- Copied, identical, from db/ede_cl.sql (group CL), which owns it.
-CREATE TABLE ref.CL_SECTEUR (
-    Secteur       varchar NOT NULL PRIMARY KEY,
-    Controleur    varchar,
-    NomControleur varchar,
-    Nom           varchar,
-    Prenom        varchar
-);
-
-CREATE FUNCTION ref.sp_getcol_CL_SECTEUR()
-RETURNS SETOF ref.CL_SECTEUR LANGUAGE sql STABLE AS $$
-    SELECT * FROM ref.CL_SECTEUR s ORDER BY s.Secteur;
-$$;
-
-CREATE FUNCTION ref.sp_get_CL_SECTEUR(Secteur text)
-RETURNS SETOF ref.CL_SECTEUR LANGUAGE sql STABLE AS $$
-    SELECT * FROM ref.CL_SECTEUR s WHERE s.Secteur = sp_get_CL_SECTEUR.Secteur;
-$$;
-
+-- ref.CL_SECTEUR and its functions are in db/ede_cl.sql.
 
 -- ===================================================================== Activity and production periods (PeriodeActiviteCheptel.vb, PeriodeProduction.vb)
 

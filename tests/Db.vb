@@ -15,9 +15,9 @@ Friend Module Db
     Private ReadOnly _Verrou As New Object
 
     ''' <summary>
-    ''' Sets the context the workers read and puts in the test breeds T1 and T2 and the entry and
-    ''' exit causes before any test can read those lists, which are loaded once per process; call
-    ''' first in every test that reaches the database.
+    ''' Sets the context the workers read and puts in the test breeds T1 and T2, the entry and exit
+    ''' causes and the CL sector T01 before any test can read those lists, which are loaded once per
+    ''' process; call first in every test that reaches the database.
     ''' </summary>
     Friend Sub Connecter()
         SyncLock _Verrou
@@ -26,6 +26,8 @@ Friend Module Db
                  ('T1', 'Race T1', 283, 'V', 1), ('T2', 'Race T2', 280, 'L', 2) ON CONFLICT DO NOTHING")
             Ede("INSERT INTO belterex.RFSIPG_CauseEntree VALUES ('A', 'Achat'), ('N', 'Naissance') ON CONFLICT DO NOTHING;
                  INSERT INTO belterex.RFSIPG_CauseSortie VALUES ('B', 'Boucherie'), ('V', 'Vente') ON CONFLICT DO NOTHING")
+            Ede("INSERT INTO ref.CL_SECTEUR (Secteur, Controleur, NomControleur, Nom, Prenom) VALUES
+                 ('T01', '67T01', 'DURAND P', 'Durand', 'Paul') ON CONFLICT DO NOTHING")
             Lordaren.Elevage.Objets.Contexte = New Lordaren.Elevage.Objets.ContexteExecution(Serveur)
         End SyncLock
     End Sub
