@@ -21,7 +21,7 @@ Public Class CheptelTests
     End Sub
 
     ''' <summary>
-    ''' The species, document types and elementary species the labels read, and the CL sector; the
+    ''' The species, document types and elementary species the labels read; the
     ''' dictionaries are read again so they hold them whatever test loaded them first.
     ''' </summary>
     Private Shared Sub References()
@@ -29,8 +29,6 @@ Public Class CheptelTests
                 ('COESPE', 'P', 'Porcins'), ('COESPE', 'V', 'Volailles'), ('COESPE', 'O', 'Ovins'), ('COESPE', 'Z7', 'Espèce Z7') ON CONFLICT DO NOTHING")
         Db.Ede("INSERT INTO belterex.REF_BELTEREX_DIVERS (CodeRef, ValRef, LibRef) VALUES
                 ('TYPDOC', 'B', 'Livre bovin'), ('TYPDOC', 'O', 'Livre bovin unitaire'), ('ESPELE', 'Z7', 'Poulet Z7') ON CONFLICT DO NOTHING")
-        Db.Ede("INSERT INTO ref.CL_SECTEUR (Secteur, Controleur, NomControleur, Nom, Prenom) VALUES
-                ('T01', '67T01', 'DURAND P', 'Durand', 'Paul') ON CONFLICT DO NOTHING")
         DictionarySpecialized.EspeceDictionary.NewInstance().ReloadFromDatabase()
         DictionarySpecialized.TypeDocumentDictionary.NewInstance().ReloadFromDatabase()
         DictionarySpecialized.EspeceElementaireDictionary.NewInstance().ReloadFromDatabase()
