@@ -36,11 +36,6 @@ Namespace GallaTor.Objets.Core
 
         Protected Overridable Sub InternalDeserializeOwnedData(reader As SerializationReader, context As Object)
             ArgumentNullException.ThrowIfNull(reader, NameOf(reader))
-            If Items Is Nothing Then
-                ' Built without a constructor by the serializer: give the list its store.
-                Dim store = GetType(System.Collections.ObjectModel.Collection(Of T)).GetField("items", BindingFlags.Instance Or BindingFlags.NonPublic)
-                store.SetValue(Me, New List(Of T))
-            End If
             For i = 1 To reader.ReadOptimizedInt32()
                 Add(DirectCast(reader.ReadObject(), T))
             Next
