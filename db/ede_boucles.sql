@@ -69,11 +69,11 @@ RETURNS SETOF belterex.SKB LANGUAGE sql STABLE AS $$
       AND ((sp_getcol_SKB_Naiss.Disponible AND s.CodUtil = 0) OR (sp_getcol_SKB_Naiss.Utilise AND s.CodUtil = 1));
 $$;
 
--- The herd's tags attributed between the two dates, whatever their type.
+-- The herd's birth tags attributed between the two dates.
 CREATE FUNCTION belterex.sp_getcol_SKB_CheptelDt(NumCheptel text, MinDtAttribution date, MaxDtAttribution date)
 RETURNS SETOF belterex.SKB LANGUAGE sql STABLE AS $$
     SELECT * FROM belterex.SKB s
-    WHERE s.Cheptel = sp_getcol_SKB_CheptelDt.NumCheptel
+    WHERE s.TypeBou = '4' AND s.Cheptel = sp_getcol_SKB_CheptelDt.NumCheptel
       AND s.TDAttribution::date BETWEEN sp_getcol_SKB_CheptelDt.MinDtAttribution AND sp_getcol_SKB_CheptelDt.MaxDtAttribution;
 $$;
 

@@ -1,4 +1,3 @@
-Imports GallaTor.Objets.Core
 Imports GallaTor.Objets.References
 Imports Lordaren.Elevage.Objets.Belterex
 Imports Xunit
@@ -54,7 +53,7 @@ Public Class BoucleTests
         InsererSkb(chept, "4", Nothing, #2020-01-01#, 1, Date.Today, veau, "FR")
         InsererSkb(chept, "4", Nothing, #2020-01-01#, 0, Date.Today.AddYears(-3))
         InsererSkb(chept, "4", Nothing, #2020-01-01#, 0, Date.Today.AddYears(-1))
-        InsererSkb(autre, "1", Nothing, #2020-01-01#, 0, Date.Today, autre, "FR")
+        InsererSkb(chept, "1", Nothing, #2020-01-01#, 0, Date.Today, autre, "FR")
         Dim id As New IdentifiantCheptel("FR", chept), aucune As DateOnly? = Nothing
 
         Dim bouc = BoucleNaissBovin.Load(New IdentifiantBovin("FR", veau))
@@ -67,7 +66,6 @@ Public Class BoucleTests
         Assert.Equal(veau, Assert.Single(BoucleNaissBovinCollection.Load(id, False, True)).Bovin.NumeroNational)
         Assert.Equal(veau, Assert.Single(BoucleNaissBovinCollection.Load(id, aucune, aucune)).Bovin.NumeroNational)
         Assert.Equal(2, BoucleNaissBovinCollection.Load(id, DateOnly.FromDateTime(Date.Today.AddYears(-2)), aucune).Count)
-        Assert.Throws(Of ObjectDataLoadException)(Function() BoucleNaissBovinCollection.Load(New IdentifiantCheptel("FR", autre), aucune, aucune))
     End Sub
 
     <Fact>
