@@ -92,7 +92,11 @@ Public Class CLTests
         Assert.Null(TauxActiviteAgentCL.Load(ocl, sect, D(2023, 1, 2)))
         Assert.Equal(3, TauxActiviteAgentCLCollection.Load().Where(Function(t) t.NumeroOcl = ocl).Count())
         Assert.Equal(3, TauxActiviteAgentCLCollection.Load(ocl).Count)
-        Assert.Equal("", TauxActiviteAgentCLCollection.Load(ocl, D(2024, 2, 1)).Single(Function(t) t.NumeroControleur = "9999").NumeroSecteur)
+        Dim sansSecteur = TauxActiviteAgentCLCollection.Load(ocl, D(2024, 2, 1)).Single(Function(t) t.NumeroControleur = "9999")
+        Assert.Equal("", sansSecteur.NumeroSecteur)
+        Db.Ede("UPDATE belterex.CL_RFTXACTI SET TXACTI = 90 WHERE NUMOCL = $1 AND NAGENT = '9999'", ocl)
+        sansSecteur.Reload()
+        Assert.Equal(0.9, sansSecteur.TauxActivite, 6)
         Assert.Equal(2, TauxActiviteAgentCLCollection.Load(sect).Where(Function(t) t.NumeroOcl = ocl).Count())
     End Sub
 

@@ -152,14 +152,20 @@ Public Class CheptelTests
         Assert.False(chept.EstAbonneNotifElec)
         Assert.Equal("", chept.InfoCheptelCategorie)
         Assert.Equal("TIERS " & num, DirectCast(chept, IAdresse).Nom)
+        Dim det = chept.NumeroDetenteurActuel, debut = D(2015, 1, 1).ToShortDateString
+        Assert.Equal($"FR {num} [FR {det}] -   ({debut}- Pas de fin)", chept.LibelleTiersComplet)
+        Assert.Equal($"FR {det} - ", chept.LibelleNumeroDetenteurNom)
+        Assert.Equal($"FR {det} -  ({debut}- Pas de fin)", chept.LibelleNumeroDetenteurNomDate)
+        Assert.Equal("", chept.LibelleDenominationSeul)
+        Assert.Equal($" ({debut}- Pas de fin)", chept.LibelleDenominationDate)
     End Sub
 
     <Fact>
     Public Sub CheptelVosgienne_Load_SonDetenteurRvgEtSesLibelles()
         Db.Connecter()
-        Dim num = Db.NouveauNumero(), det = Db.NouveauNumero(), autre = Db.NouveauNumero()
+        Dim num = Db.NouveauNumero(), det = Db.NouveauNumero(), autre = Db.NouveauNumero(), sansDet = Db.NouveauNumero()
         Db.Ede("INSERT INTO belterex.RVG_CHEPTEL (TypeTiers, CpTiers, NumeroTiers, NumDetenteur, DateDebutActivite, DateFinActivite) VALUES
-                (16, 'FR', $1, $2, '2012-01-01', '2020-06-30'), (1, 'FR', $3, $2, '2012-01-01', NULL)", num, det, autre)
+                (16, 'FR', $1, $2, '2012-01-01', '2020-06-30'), (1, 'FR', $3, $2, '2012-01-01', NULL), (16, 'FR', $4, $4, '2012-01-01', NULL)", num, det, autre, sansDet)
         InsererDetenteur("RVG_DETENTEUR", det, "VOSGES")
 
         Dim chept = CheptelVosgienne.Load(New IdentifiantCheptel("FR", num))
@@ -170,6 +176,10 @@ Public Class CheptelTests
         Assert.Equal($"FR {det} - M. VOSGES", chept.LibelleNumeroDetenteurNom)
         Assert.Equal("", chept.InfoCheptelCategorie)
         Assert.Null(CheptelVosgienne.Load(New IdentifiantCheptel("FR", autre)))
+        Dim orphelin = CheptelVosgienne.Load(New IdentifiantCheptel("FR", sansDet))
+        Assert.Equal($"FR {sansDet} [FR {sansDet}] -   ({D(2012, 1, 1).ToShortDateString}- Pas de fin)", orphelin.LibelleTiersComplet)
+        Assert.Equal("", orphelin.LibelleDenominationSeul)
+        Assert.Equal($"FR {sansDet} - ", orphelin.LibelleNumeroDetenteurNom)
     End Sub
 
     <Fact>
@@ -182,10 +192,12 @@ Public Class CheptelTests
             Db.Ede($"INSERT INTO belterex.{table} (PaysCheptel, NumCheptel, PaysDetenteur, NumDetenteur, DtDebut, DtFin) VALUES
                     ('FR', $1, 'FR', $3, '2010-01-01', '2014-12-31'), ('FR', $2, 'FR', $3, '2015-01-01', NULL)", c1, c2, det)
         Next
+        Db.Ede("INSERT INTO belterex.CONDUITE_CHEPTEL (PaysDetenteur, NumDetenteur, DtDebut, DtFin) VALUES ('FR', $1, '2000-01-01', '2001-01-01')", det)
 
         Dim holder = Detenteur.Load("FR", det)
         Assert.Equal("Colmar", holder.Commune)
-        Assert.Equal(2, holder.PeriodesConduite.Count)
+        Assert.Equal(3, holder.PeriodesConduite.Count)
+        Assert.Equal($" ({D(2000, 1, 1).ToShortDateString})", holder.PeriodesConduite(0).IdentiteEntiteMetier)
         Assert.Equal(c2, Assert.Single(holder.PeriodesConduiteActives).NumeroCheptel.Numero)
         Dim vosgien = DetenteurVosgienne.Load("FR", det)
         Assert.Equal(2, vosgien.PeriodesConduite.Count)
@@ -267,6 +279,14 @@ Public Class CheptelTests
         Assert.False(AboNotifElecCollection.EstActifOvinCaprin(chept, le2021))
         Assert.Equal(D(2019, 1, 1), AboNotifElecCollection.DateMinimumActifOvinCaprin(chept, D(2019, 6, 1)))
         Assert.True(chept.EstAbonneNotifElec)
+        ' No table comes back when the server cannot be reached: the empty date, not an error.
+        Try
+            Lordaren.Elevage.Objets.Contexte = New Lordaren.Elevage.Objets.ContexteExecution(New Lordaren.Core.Data.ServeurSql("127.0.0.1", 1))
+            Assert.Equal(Nothing, AboNotifElecCollection.DateMinimumActifBovin(chept, le2021))
+            Assert.False(AboNotifElecCollection.EstActifOvinCaprin(chept, le2021))
+        Finally
+            Lordaren.Elevage.Objets.Contexte = New Lordaren.Elevage.Objets.ContexteExecution(Db.Serveur)
+        End Try
     End Sub
 
     <Fact>

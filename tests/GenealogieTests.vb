@@ -10,7 +10,7 @@ Public Class GenealogieTests
         Db.Ede("INSERT INTO belterex.BOV (CpBovin, NumBovin, Sexe, DtNaissance) VALUES ('FR', $1, 'F', '2022-01-01')", veau)
         Db.Ede("INSERT INTO belterex.GEN (CpBovin, Bovin, Race, CPNumMere, NumMere, CPNumPere, NumPere, Nom, NomMere, NomPere,
                 CPGPM, NumGPM, NomGPM, RacMerePor, RacPere, CTranspl) VALUES
-                ('FR', $1, 'T1', 'FR', $2, 'FR', $3, ' VEAU ', 'MERE', 'PERE', 'FR', $4, ' GRANDPERE ', 'T2', 'T1', 'N')",
+                ('FR', $1, 'T1', 'FR', $2, 'FR', $3, ' VEAU ', 'MERE', 'PERE', 'FR', $4, ' GRANDPERE ', 'T2', 'T1', 'O')",
                veau, mere, pere, gpm)
 
         Dim gen = Bovin.Load(New IdentifiantBovin("FR", veau)).Genealogie
@@ -21,7 +21,7 @@ Public Class GenealogieTests
         Assert.Equal(gpm, gen.GrandPereMaternel.NumeroNational)
         Assert.Equal("GRANDPERE", gen.NomGrandPereMaternel)
         Assert.Equal("T1", gen.RacePere.CodeRace)
-        Assert.False(gen.Transplantation)
+        Assert.True(gen.Transplantation)
         Assert.Equal("T2", gen.RaceMere.CodeRace)
         Assert.Null(Genealogie.Load(New IdentifiantBovin("FR", Db.NouveauNumero())))
     End Sub

@@ -116,6 +116,11 @@ Public Class MajICTests
         Assert.Equal("N/A", instr.LibelleMajOk)
         Assert.Equal("N/A", instr.LibelleNombreEnregristrements)
         Assert.Equal(idTable, instr.Table.IdTable)
+        Dim autreElt = InsererElement("Cheptels"), autreTable = InsererTable(autreElt, "CHE")
+        instr.CodeTable = autreTable
+        Assert.Equal(autreTable, instr.Table.IdTable)
+        tbl.CodeElement = autreElt
+        Assert.Equal(autreElt, tbl.Element.IdElement)
     End Sub
 
     <Fact>
@@ -143,6 +148,8 @@ Public Class MajICTests
         Dim ligne = Element.Load(e1).Programmations.Single()
         Assert.Equal(prog, ligne.CodeProgramme)
         Assert.Equal("Bovins", ligne.Element.Titre)
+        ligne.CodeElement = e2
+        Assert.Equal("Cheptels", ligne.Element.Titre)
     End Sub
 
     <Fact>
@@ -285,6 +292,7 @@ Public Class MajICTests
         Assert.Equal("sp_SPTBCH_Charge", sp.ProcedureName)
         Assert.Equal("BelterexCpb.belterex.sp_SPTBCH_Charge", sp.Id)
         Assert.Equal(sp, New StoredProcs("BelterexCpb", "belterex.sp_SPTBCH_Charge"))
+        Assert.False(sp.Equals("BelterexCpb.belterex.sp_SPTBCH_Charge"))
         Dim vide As New StoredProcs(String.Empty)
         Assert.True(vide.IsEmpty)
         Assert.Equal(String.Empty, vide.Id)

@@ -16,6 +16,7 @@ Public Class RaceTests
         Assert.Equal(283S, t1.DureeGestation)
         Assert.True(Race.RaceExists("T2"))
         Assert.False(Race.RaceExists("ZZ"))
+        Assert.False(Race.RaceExists("XX"))
         Assert.Null(Race.GetRace("ZZ"))
         Assert.Null(Race.GetRace(String.Empty))
     End Sub

@@ -19,6 +19,8 @@ Public Class WorkerTests
             Assert.NotSame(premier, autre)
             Assert.Equal("localhost", autre.ServerNameOrIp)
             Assert.NotNull(autre.GetDataRow(System.Data.CommandType.Text, "SELECT 1 AS Un"))
+            Contexte = Nothing
+            Assert.Throws(Of InvalidOperationException)(Function() Lordaren.Data.NewEdeDataWorker.NewInstance())
         Finally
             Contexte = New ContexteExecution(Db.Serveur)
         End Try

@@ -178,7 +178,7 @@ Namespace Belterex
             ' A default dtActif makes the internal loader throw ArgumentNullException, so callers
             ' must pass a real date.
             Dim colAbonement = LoadActif(chept, dtActif)
-            If colAbonement.Count = 0 Then Return Nothing
+            If colAbonement Is Nothing OrElse colAbonement.Count = 0 Then Return Nothing
 
             For Each abo In colAbonement
                 ' The match is ordinal and case-sensitive with no trimming, so only codes
@@ -209,7 +209,7 @@ Namespace Belterex
             ' what EstActifOvinCaprin tests.
             Dim dtMinimum As DateOnly = Nothing
             Dim colAbonement = LoadActif(chept, dtActif)
-            If colAbonement.Count = 0 Then Return Nothing
+            If colAbonement Is Nothing OrElse colAbonement.Count = 0 Then Return Nothing
 
             For Each abo In colAbonement
                 ' The same ordinal, case-sensitive prefix rule applies, here for "OC".

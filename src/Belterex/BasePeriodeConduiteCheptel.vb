@@ -74,7 +74,7 @@ Public MustInherit Class BasePeriodeConduiteCheptel
 
     Public Overrides ReadOnly Property IdentiteEntiteMetier() As String
         Get
-            Return Me._NumeroCheptel.ToString & " (" & Me._DtDebut.ToShortDateString & ")"
+            Return Me._NumeroCheptel?.ToString & " (" & Me._DtDebut.ToShortDateString & ")"
         End Get
     End Property
 

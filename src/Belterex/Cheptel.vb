@@ -293,10 +293,10 @@ Namespace Belterex
                 ' 12345678] - name town (start- Pas de fin)".
                 If DateFinActivite <> Nothing Then
                     Return _
-                        "{0} [FR {1}] - {2} {3} ({4}-{5})".ToFormatInvariant(FormattedNumeroTiers, NumeroDetenteurActuel, det.NomComplet, det.Commune, DateDebutActivite.ToShortDateString, DateFinActivite.ToShortDateString)
+                        "{0} [FR {1}] - {2} {3} ({4}-{5})".ToFormatInvariant(FormattedNumeroTiers, NumeroDetenteurActuel, det?.NomComplet, det?.Commune, DateDebutActivite.ToShortDateString, DateFinActivite.ToShortDateString)
                 Else
                     Return _
-                       "{0} [FR {1}] - {2} {3} ({4}- Pas de fin)".ToFormatInvariant(FormattedNumeroTiers, NumeroDetenteurActuel, det.NomComplet, det.Commune, DateDebutActivite.ToShortDateString)
+                       "{0} [FR {1}] - {2} {3} ({4}- Pas de fin)".ToFormatInvariant(FormattedNumeroTiers, NumeroDetenteurActuel, det?.NomComplet, det?.Commune, DateDebutActivite.ToShortDateString)
                 End If
             End Get
         End Property
@@ -321,7 +321,7 @@ Namespace Belterex
             Get
                 Dim det As Detenteur = Belterex.Detenteur.Load(_PaysDetenteurActuel, NumeroDetenteurActuel)
                 Return _
-                    "FR {0} - {1}".ToFormatInvariant(NumeroDetenteurActuel, det.NomComplet)
+                    "FR {0} - {1}".ToFormatInvariant(NumeroDetenteurActuel, det?.NomComplet)
             End Get
         End Property
         Public Overrides ReadOnly Property LibelleNumeroDetenteurNomDate As String
@@ -329,17 +329,17 @@ Namespace Belterex
                 Dim det As Detenteur = Belterex.Detenteur.Load(_PaysDetenteurActuel, NumeroDetenteurActuel)
                 If DateFinActivite <> Nothing Then
                     Return _
-                        "FR {0} - {1} ({2}-{3})".ToFormatInvariant(NumeroDetenteurActuel, det.NomComplet, DateDebutActivite.ToShortDateString, DateFinActivite.ToShortDateString)
+                        "FR {0} - {1} ({2}-{3})".ToFormatInvariant(NumeroDetenteurActuel, det?.NomComplet, DateDebutActivite.ToShortDateString, DateFinActivite.ToShortDateString)
                 Else
                     Return _
-                        "FR {0} - {1} ({2}- Pas de fin)".ToFormatInvariant(NumeroDetenteurActuel, det.NomComplet, DateDebutActivite.ToShortDateString)
+                        "FR {0} - {1} ({2}- Pas de fin)".ToFormatInvariant(NumeroDetenteurActuel, det?.NomComplet, DateDebutActivite.ToShortDateString)
                 End If
             End Get
         End Property
         Public Overrides ReadOnly Property LibelleDenominationSeul As String
             Get
                 Return _
-                    Belterex.Detenteur.Load(_PaysDetenteurActuel, NumeroDetenteurActuel).NomComplet
+                    If(Belterex.Detenteur.Load(_PaysDetenteurActuel, NumeroDetenteurActuel)?.NomComplet, String.Empty)
             End Get
         End Property
         Public Overrides ReadOnly Property LibelleDenominationDate As String
@@ -347,10 +347,10 @@ Namespace Belterex
                 Dim det As Detenteur = Belterex.Detenteur.Load(_PaysDetenteurActuel, NumeroDetenteurActuel)
                 If DateFinActivite <> Nothing Then
                     Return _
-                        "{0} ({1}-{2})".ToFormatInvariant(det.NomComplet, DateDebutActivite.ToShortDateString, DateFinActivite.ToShortDateString)
+                        "{0} ({1}-{2})".ToFormatInvariant(det?.NomComplet, DateDebutActivite.ToShortDateString, DateFinActivite.ToShortDateString)
                 Else
                     Return _
-                        "{0} ({1}- Pas de fin)".ToFormatInvariant(det.NomComplet, DateDebutActivite.ToShortDateString)
+                        "{0} ({1}- Pas de fin)".ToFormatInvariant(det?.NomComplet, DateDebutActivite.ToShortDateString)
                 End If
             End Get
         End Property

@@ -144,16 +144,16 @@ Public Class CheptelVosgienne
 
     Public Overrides ReadOnly Property LibelleTiersComplet As String
         Get
-            ' The holder is loaded on every read, not taken from the DetenteurActuel cache. det is
-            ' dereferenced without a check, so a holder must exist for the current number.
+            ' The holder is loaded on every read, not taken from the DetenteurActuel cache. With no
+            ' holder for the current number, its name and town are left empty.
             Dim det = DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
             If Me.DateFinActivite <> New DateOnly Then
                 ' The dates come from ToShortDateString and follow the current culture, even
                 ' though the pattern is formatted invariantly. Example: "123 [FR 88001234] - name
                 ' town (01/03/2010-31/12/2020)".
-                Return "{0} [FR {1}] - {2} {3} ({4}-{5})".ToFormatInvariant(Me.FormattedNumeroTiers, Me.NumeroDetenteurActuel, det.NomComplet, det.Commune, Me.DateDebutActivite.ToShortDateString, Me.DateFinActivite.ToShortDateString)
+                Return "{0} [FR {1}] - {2} {3} ({4}-{5})".ToFormatInvariant(Me.FormattedNumeroTiers, Me.NumeroDetenteurActuel, det?.NomComplet, det?.Commune, Me.DateDebutActivite.ToShortDateString, Me.DateFinActivite.ToShortDateString)
             Else
-                Return "{0} [FR {1}] - {2} {3} ({4}- Pas de fin)".ToFormatInvariant(Me.FormattedNumeroTiers, Me.NumeroDetenteurActuel, det.NomComplet, det.Commune, Me.DateDebutActivite.ToShortDateString)
+                Return "{0} [FR {1}] - {2} {3} ({4}- Pas de fin)".ToFormatInvariant(Me.FormattedNumeroTiers, Me.NumeroDetenteurActuel, det?.NomComplet, det?.Commune, Me.DateDebutActivite.ToShortDateString)
             End If
         End Get
     End Property
@@ -183,7 +183,7 @@ Public Class CheptelVosgienne
     Public Overrides ReadOnly Property LibelleNumeroDetenteurNom As String
         Get
             Dim det = DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
-            Return "FR {0} - {1}".ToFormatInvariant(NumeroDetenteurActuel, det.NomComplet)
+            Return "FR {0} - {1}".ToFormatInvariant(NumeroDetenteurActuel, det?.NomComplet)
         End Get
     End Property
 
@@ -192,9 +192,9 @@ Public Class CheptelVosgienne
             Dim det = DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)
 
             If Me.DateFinActivite <> Nothing Then
-                Return "FR {0} - {1} ({2}-{3})".ToFormatInvariant(NumeroDetenteurActuel, det.NomComplet, Me.DateDebutActivite.ToShortDateString, Me.DateFinActivite.ToShortDateString)
+                Return "FR {0} - {1} ({2}-{3})".ToFormatInvariant(NumeroDetenteurActuel, det?.NomComplet, Me.DateDebutActivite.ToShortDateString, Me.DateFinActivite.ToShortDateString)
             Else
-                Return "FR {0} - {1} ({2}- Pas de fin)".ToFormatInvariant(NumeroDetenteurActuel, det.NomComplet, Me.DateDebutActivite.ToShortDateString)
+                Return "FR {0} - {1} ({2}- Pas de fin)".ToFormatInvariant(NumeroDetenteurActuel, det?.NomComplet, Me.DateDebutActivite.ToShortDateString)
             End If
         End Get
     End Property
@@ -205,7 +205,7 @@ Public Class CheptelVosgienne
 
     Public Overrides ReadOnly Property LibelleDenominationSeul As String
         Get
-            Return DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel).NomComplet
+            Return If(DetenteurVosgienne.Load(Me._PaysDetenteurActuel, Me.NumeroDetenteurActuel)?.NomComplet, String.Empty)
         End Get
     End Property
 
@@ -216,9 +216,9 @@ Public Class CheptelVosgienne
             If Me.DateFinActivite <> Nothing Then
                 ' Passing Nothing as the provider means the current culture applies. All arguments
                 ' are already strings.
-                Return String.Format(Nothing, "{0} ({1}-{2})", det.NomComplet, Me.DateDebutActivite.ToShortDateString, Me.DateFinActivite.ToShortDateString)
+                Return String.Format(Nothing, "{0} ({1}-{2})", det?.NomComplet, Me.DateDebutActivite.ToShortDateString, Me.DateFinActivite.ToShortDateString)
             Else
-                Return String.Format(Nothing, "{0} ({1}- Pas de fin)", det.NomComplet, Me.DateDebutActivite.ToShortDateString)
+                Return String.Format(Nothing, "{0} ({1}- Pas de fin)", det?.NomComplet, Me.DateDebutActivite.ToShortDateString)
             End If
         End Get
     End Property

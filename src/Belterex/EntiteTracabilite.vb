@@ -147,8 +147,8 @@ Namespace Belterex
             End If
 
             ' Nom and Adresse2 are set to empty when null. Adresse1, CPostal and NomCommune are
-            ' set only when present, otherwise the new SimpleAdresse keeps its own values. When
-            ' Commune is null, _CommuneINSEE keeps its previous value.
+            ' set only when present, otherwise the new SimpleAdresse keeps its own values. A null
+            ' Commune clears _CommuneINSEE.
             If Not dRow.IsNull("Adresse1") Then _MyAdresse.SetAdresse1(dRow.Item("Adresse1").ToString())
             If Not dRow.IsNull("Adresse2") Then
                 _MyAdresse.SetAdresse2(dRow.Item("Adresse2").ToString())
@@ -156,7 +156,7 @@ Namespace Belterex
                 _MyAdresse.SetAdresse2(String.Empty)
             End If
             If Not dRow.IsNull("CPostal") Then _MyAdresse.SetCPostal(dRow.Item("CPostal").ToString())
-            If Not dRow.IsNull("Commune") Then _CommuneINSEE = dRow.Item("Commune").ToString()
+            _CommuneINSEE = If(dRow.IsNull("Commune"), Nothing, dRow.Item("Commune").ToString())
             If Not dRow.IsNull("NomCommune") Then _MyAdresse.SetCommune(dRow.Item("NomCommune").ToString())
             ' Periods cost one more query for every filled entity. Load receives Me, so this call
             ' stays after all other fields are set.

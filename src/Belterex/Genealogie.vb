@@ -307,7 +307,7 @@ Namespace Belterex
         ''' </summary>
         Public ReadOnly Property RaceMere() As Race
             Get
-                If Me.Transplantation = False Then
+                If Me.Transplantation Then
                     Return Me.RaceMerePorteuse
                 Else
                     Return Nothing

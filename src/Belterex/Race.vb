@@ -308,7 +308,7 @@ Public NotInheritable Class Race
 #End Region
 
         Public Shared Function Load() As RaceDictionary
-            Return New RaceDictionary(RaceCollection.Load(True))
+            Return New RaceDictionary(RaceCollection.Load(False))
         End Function
 
     End Class

@@ -159,9 +159,8 @@ Public NotInheritable Class TauxActiviteAgentCL
     ''' </summary>
     Protected Overrides ReadOnly Property ReloadDataRow() As DataRow
         Get
-            ' Reload sends the sector's controller number rather than _NAgent itself, so the key
-            ' goes through NumeroSecteur and GetSecteur before reaching the procedure.
-            Return ReadData(Me.NumeroOcl, Me.Secteur, Me.DateDebut)
+            ' Reload sends the row's own agent number, which need not name a sector.
+            Return ReadData(Me.NumeroOcl, Me.NumeroControleur, Me.DateDebut)
         End Get
     End Property
 
@@ -279,16 +278,14 @@ Public NotInheritable Class TauxActiviteAgentCL
     ''' Lecture du taux d'activité
     ''' </summary>
     ''' <param name="numOcl">Numéro d'oclcalisation</param>
-    ''' <param name="nAgent">Secteur de l'agent</param>
+    ''' <param name="nAgent">Numéro de l'agent</param>
     ''' <param name="dtDebut">Date début de session</param>
     ''' <returns>DataRow</returns>
-    Private Shared Function ReadData(numOcl As String, nAgent As Secteur, dtDebut As DateOnly) As DataRow
-        ' @NAGENT takes the controller number of the sector passed in, not the agent string of an
-        ' existing row.
+    Private Shared Function ReadData(numOcl As String, nAgent As String, dtDebut As DateOnly) As DataRow
         Return NewEdeDataWorker.NewInstance().GetDataRow(CommandType.StoredProcedure,
                                                  "belterex.sp_get_CL_RFTXACTI_Id",
                                                  New SqlClient.SqlParameter("@NUMOCL", numOcl),
-                                                 New SqlClient.SqlParameter("@NAGENT", nAgent.NumeroControleur),
+                                                 New SqlClient.SqlParameter("@NAGENT", nAgent),
                                                  New SqlClient.SqlParameter("@DATEDEB", dtDebut))
     End Function
 
@@ -303,7 +300,7 @@ Public NotInheritable Class TauxActiviteAgentCL
         ' Only the sector is checked; numOcl goes to the procedure as given.
         If nAgent Is Nothing Then Throw New ArgumentNullException("nAgent")
 
-        Dim dRow As DataRow = ReadData(numOcl, nAgent, dtDebut)
+        Dim dRow As DataRow = ReadData(numOcl, nAgent.NumeroControleur, dtDebut)
         ' A single loaded row is always given position 1, and no matching row gives Nothing.
         If (dRow IsNot Nothing) Then Return New TauxActiviteAgentCL(dRow, 1)
         Return Nothing

@@ -291,6 +291,7 @@ Namespace MajIC
                 If Not Object.Equals(_CdTable, value) Then
                     OnPropertyChanging("CodeTable")
                     _CdTable = value
+                    _Loaded_Table = False
                     OnPropertyChanged("CodeTable")
                 End If
             End Set

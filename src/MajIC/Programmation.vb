@@ -250,6 +250,7 @@ Namespace MajIC
                 If Not Object.Equals(_CdElement, value) Then
                     OnPropertyChanging("CodeElement")
                     _CdElement = value
+                    _Loaded_Element = False
                     OnPropertyChanged("CodeElement")
                 End If
             End Set

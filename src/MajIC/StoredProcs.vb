@@ -139,7 +139,7 @@ Public NotInheritable Class StoredProcs
     ''' <returns>TRUE si des objets sont égaux</returns>
     ''' <remarks></remarks>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        If obj Is Nothing Then Return False
+        If TypeOf obj IsNot StoredProcs Then Return False
 
         ' Equals and GetHashCode both go through FullName, so they stay consistent. Every empty
         ' object has FullName [Non défini], so all empty objects compare equal.

@@ -427,6 +427,7 @@ Namespace MajIC
                 If Not Object.Equals(Me._CdElement, value) Then
                     MyBase.OnPropertyChanging(New String() {"CodeElement"})
                     Me._CdElement = value
+                    Me._Loaded_Element = False
                     MyBase.OnPropertyChanged(New String() {"CodeElement"})
                 End If
             End Set

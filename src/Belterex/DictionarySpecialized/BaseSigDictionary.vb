@@ -16,6 +16,7 @@ Public MustInherit Class BaseSigDictionary
 
     Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
         MyBase.New(info, context)
+        _Code = info.GetString("Code")
     End Sub
 
 #End Region 'Ctor
@@ -25,6 +26,7 @@ Public MustInherit Class BaseSigDictionary
     <Security.SecurityCritical>
     Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
         MyBase.GetObjectData(info, context)
+        info.AddValue("Code", _Code)
     End Sub
 
 #End Region 'S�rialisation
@@ -45,10 +47,16 @@ Public MustInherit Class BaseSigDictionary
     '''Recharge le dictionnaire depuis la BDD
     ''' </summary>
     Public Sub ReloadFromDatabase()
-        ' Cleared first so rows removed from the table disappear. If the load throws, the
-        ' dictionary is left empty or partly filled.
-        Me.Clear()
-        LoadFromDatabase()
+        ' The rows are read before the dictionary is cleared, and swapped in under a lock, so that
+        ' it is not empty while the query runs and two reloads do not mix. Clearing drops the rows
+        ' removed from the table.
+        Dim rows = RefSigDiversCollection.Load(_Code)
+        SyncLock Me
+            Me.Clear()
+            For Each v In rows
+                MyBase.Add(v.ValParam, v)
+            Next
+        End SyncLock
     End Sub
 
 #End Region 'Chargement & rechargement
