@@ -71,6 +71,7 @@ Public Class CLTests
         Assert.Equal({1}, ids(ActiviteCLCollection.Load(sect, "202403", "A4")))
         Assert.Null(ActiviteCL.Load(id + 1).UniteLaitiere)
         Assert.Null(ActiviteCL.Load(id + 1).Cheptel)
+        Assert.Null(ActiviteCL.Load(id + 3))
         Assert.Throws(Of ArgumentNullException)(Function() ActiviteCLCollection.Load(sect, Nothing, D(2024, 1, 1)))
     End Sub
 

@@ -699,11 +699,14 @@ Namespace Belterex
 
 
         ''' <summary>
-        ''' Builds the activity directly from the single row returned for this key.
+        ''' Builds the activity from the single row returned for this key, or Nothing when there is
+        ''' none.
         ''' </summary>
         Public Shared Function Load(ByVal id As Integer) As ActiviteCL
 
-            Return New ActiviteCL(ReadData(id), 1)
+            Dim dRow As DataRow = ReadData(id)
+            If dRow IsNot Nothing Then Return New ActiviteCL(dRow, 1)
+            Return Nothing
 
         End Function
 
