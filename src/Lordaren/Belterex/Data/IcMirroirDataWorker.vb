@@ -36,7 +36,6 @@ Friend NotInheritable Class IcMirroirDataWorker
             Dim sDatabaseName = "EDE"
             If Contexte Is Nothing Then Throw New InvalidOperationException("Contexte n'est pas défini : l'appelant indique le serveur avant le premier chargement.")
             If _Instance Is Nothing OrElse
-               Contexte Is Nothing OrElse
                _Instance.ServerNameOrIp <> Contexte.OldServeurSql.ServerNameOrIp OrElse
                _Instance.ServerPort <> Contexte.OldServeurSql.ServerPort OrElse
                _Instance.DatabaseName <> sDatabaseName Then
