@@ -28,7 +28,7 @@ Public NotInheritable Class NewBelterexIpgDataWorker
     Public Shared Function NewInstance() As NewBelterexIpgDataWorker
         SyncLock _Mylock
             Dim sDatabaseName = "BelterexIpg"
-            If Contexte Is Nothing Then Throw New InvalidOperationException("Contexte n'est pas défini : l'appelant indique le serveur avant le premier chargement.")
+            VerifierContexte()
             If _Instance Is Nothing OrElse
                _Instance.ServerNameOrIp <> Contexte.OldServeurSql.ServerNameOrIp OrElse
                _Instance.ServerPort <> Contexte.OldServeurSql.ServerPort Then

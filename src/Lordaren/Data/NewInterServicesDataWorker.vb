@@ -28,7 +28,7 @@ Public NotInheritable Class NewInterServicesDataWorker
     Public Shared Function NewInstance() As NewInterServicesDataWorker
         SyncLock _Mylock
             Dim sDatabaseName = "InterServices"
-            If Contexte Is Nothing Then Throw New InvalidOperationException("Contexte n'est pas défini : l'appelant indique le serveur avant le premier chargement.")
+            VerifierContexte()
             If _Instance Is Nothing OrElse
                _Instance.ServerNameOrIp <> Contexte.OldServeurSql.ServerNameOrIp OrElse
                _Instance.ServerPort <> Contexte.OldServeurSql.ServerPort Then

@@ -34,7 +34,7 @@ Friend NotInheritable Class IcMirroirDataWorker
         ' instance.
         SyncLock _Mylock
             Dim sDatabaseName = "EDE"
-            If Contexte Is Nothing Then Throw New InvalidOperationException("Contexte n'est pas défini : l'appelant indique le serveur avant le premier chargement.")
+            VerifierContexte()
             If _Instance Is Nothing OrElse
                _Instance.ServerNameOrIp <> Contexte.OldServeurSql.ServerNameOrIp OrElse
                _Instance.ServerPort <> Contexte.OldServeurSql.ServerPort OrElse
