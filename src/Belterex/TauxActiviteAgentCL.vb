@@ -147,7 +147,7 @@ Public NotInheritable Class TauxActiviteAgentCL
         ' TXACTI and DMAJ are converted without a NULL test, so a NULL in either makes CDbl or
         ' CDate throw. The two dates go through DateOnlyHelper.FromDB.
         _TxActi = CDbl(dRow.Item("TXACTI"))
-        _numOcl = dRow.Item("NUMOCL").ToString
+        _NumOcl = dRow.Item("NUMOCL").ToString
         _DateDeb = GallaTor.TimeDateHelpers.DateOnlyHelper.FromDB(dRow, "DATEDEB")
         _DateFin = GallaTor.TimeDateHelpers.DateOnlyHelper.FromDB(dRow, "DATEFIN")
         _NAgent = dRow.Item("NAGENT").ToString
