@@ -420,7 +420,7 @@ Public NotInheritable Class TaureauPotentiel
         If (cheptPresence Is Nothing) Then Throw New ArgumentNullException("cheptPresence")
 
         ' Delegates to the identifier overload, which checks the extracted numbers again.
-        Return Load(bov.Numero, CheptPresence.NumeroCheptel)
+        Return Load(bov.Numero, cheptPresence.NumeroCheptel)
     End Function
 
     ''' <summary>
