@@ -63,8 +63,7 @@ End Sub
 Public Shared Function NewInstance() As TauxActiviteAgentCLCollection
      ' This is the only public way to get an empty instance, and every load path below starts from
      ' it.
-     Dim oCol As TauxActiviteAgentCLCollection = New TauxActiviteAgentCLCollection()
-     Return oCol
+     Return New TauxActiviteAgentCLCollection()
 End Function
 
  ''' -----------------------------------------------------------------------------
