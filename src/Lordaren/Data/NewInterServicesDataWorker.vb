@@ -32,8 +32,8 @@ Public NotInheritable Class NewInterServicesDataWorker
             If _Instance Is Nothing OrElse
                _Instance.ServerNameOrIp <> Contexte.OldServeurSql.ServerNameOrIp OrElse
                _Instance.ServerPort <> Contexte.OldServeurSql.ServerPort Then
-                Dim c = BuildConnectionStringFromContext(Contexte.OldServeurSql, sDatabaseName, "majic", "<password>")
-                _Instance = New NewInterServicesDataWorker(c, sDatabaseName)
+                Dim sCnxString = BuildConnectionStringFromContext(Contexte.OldServeurSql, sDatabaseName, "majic", "<password>")
+                _Instance = New NewInterServicesDataWorker(sCnxString, sDatabaseName)
             End If
 
             Return _Instance

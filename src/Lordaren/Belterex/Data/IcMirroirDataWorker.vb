@@ -39,8 +39,8 @@ Friend NotInheritable Class IcMirroirDataWorker
                _Instance.ServerNameOrIp <> Contexte.OldServeurSql.ServerNameOrIp OrElse
                _Instance.ServerPort <> Contexte.OldServeurSql.ServerPort OrElse
                _Instance.DatabaseName <> sDatabaseName Then
-                Dim c = BuildConnectionStringFromContext(Contexte.OldServeurSql, sDatabaseName, "majic", "<password>")
-                _Instance = New IcMirroirDataWorker(c, sDatabaseName)
+                Dim sCnxString = BuildConnectionStringFromContext(Contexte.OldServeurSql, sDatabaseName, "majic", "<password>")
+                _Instance = New IcMirroirDataWorker(sCnxString, sDatabaseName)
             End If
 
             Return _Instance
