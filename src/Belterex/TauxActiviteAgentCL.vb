@@ -293,14 +293,14 @@ Public NotInheritable Class TauxActiviteAgentCL
     ''' LOAD : taux d'activité d'un agent CL
     ''' </summary>
     ''' <param name="numOcl">Numéro d'oclcalisation</param>
-    ''' <param name="nAgent">Secteur de l'agent</param>
+    ''' <param name="controleur">Secteur de l'agent</param>
     ''' <param name="dtDebut">Date début de session</param>
     ''' <returns>TauxActiviteAgentCL</returns>
-    Public Shared Function Load(numOcl As String, nAgent As Secteur, dtDebut As DateOnly) As TauxActiviteAgentCL
+    Public Shared Function Load(numOcl As String, controleur As Secteur, dtDebut As DateOnly) As TauxActiviteAgentCL
         ' Only the sector is checked; numOcl goes to the procedure as given.
-        If nAgent Is Nothing Then Throw New ArgumentNullException("nAgent")
+        If controleur Is Nothing Then Throw New ArgumentNullException("controleur")
 
-        Dim dRow As DataRow = ReadData(numOcl, nAgent.NumeroControleur, dtDebut)
+        Dim dRow As DataRow = ReadData(numOcl, controleur.NumeroControleur, dtDebut)
         ' A single loaded row is always given position 1, and no matching row gives Nothing.
         If (dRow IsNot Nothing) Then Return New TauxActiviteAgentCL(dRow, 1)
         Return Nothing
@@ -310,18 +310,18 @@ Public NotInheritable Class TauxActiviteAgentCL
     ''' LOAD : taux d'activité d'un agent CL à une date
     ''' </summary>
     ''' <param name="numOcl">Numéro d'oclcalisation</param>
-    ''' <param name="nAgent">Secteur de l'agent</param>
+    ''' <param name="controleur">Secteur de l'agent</param>
     ''' <param name="dtRech">Date à rechercher</param>
     ''' <returns>TauxActiviteAgentCL</returns>
-    Public Shared Function LoadDateRech(numOcl As String, nAgent As Secteur, dtRech As DateOnly) As TauxActiviteAgentCL
-        If nAgent Is Nothing Then Throw New ArgumentNullException("nAgent")
+    Public Shared Function LoadDateRech(numOcl As String, controleur As Secteur, dtRech As DateOnly) As TauxActiviteAgentCL
+        If controleur Is Nothing Then Throw New ArgumentNullException("controleur")
 
         ' Unlike Load, which passes an exact start date, this procedure receives a search date,
         ' and the procedure decides which row matches it.
         Dim dRow As DataRow = NewEdeDataWorker.NewInstance().GetDataRow(CommandType.StoredProcedure,
                                                  "belterex.sp_get_CL_RFTXACTI_OclAgentDtRech",
                                                  New SqlClient.SqlParameter("@NUMOCL", numOcl),
-                                                 New SqlClient.SqlParameter("@NAGENT", nAgent.NumeroControleur),
+                                                 New SqlClient.SqlParameter("@NAGENT", controleur.NumeroControleur),
                                                  New SqlClient.SqlParameter("@DtRech", dtRech))
         If (dRow IsNot Nothing) Then Return New TauxActiviteAgentCL(dRow, 1)
         Return Nothing
