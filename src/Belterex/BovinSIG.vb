@@ -330,7 +330,7 @@ Namespace Belterex
             With NewEdeDataWorker.NewInstance
                 Dim args() As SqlParameter = New SqlParameter() {New SqlParameter("@COPAIP", bovin.CodePays), _
                                                                  New SqlParameter("@NUNATI", bovin.NumeroNational)}
-                Return CType(.GetDataRow(System.Data.CommandType.StoredProcedure, "belterex.sp_get_BOVIDE", args), System.Data.DataRow)
+                Return .GetDataRow(System.Data.CommandType.StoredProcedure, "belterex.sp_get_BOVIDE", args)
             End With
         End Function
 
@@ -458,7 +458,7 @@ Namespace Belterex
                                                              New SqlParameter("@Sexe", CInt(sexe)), _
                                                              New SqlParameter("@TestHasRefGen", testHasRefGen), _
                                                              New SqlParameter("@HasRefGen", hasRefGen)}
-            Dim dTbl As System.Data.DataTable = CType(worker.GetDataTable(handler, CommandType.StoredProcedure, "belterex.sp_getcol_BOVIDE_MulticritereEcb", args), System.Data.DataTable)
+            Dim dTbl As System.Data.DataTable = worker.GetDataTable(handler, CommandType.StoredProcedure, "belterex.sp_getcol_BOVIDE_MulticritereEcb", args)
 
             ' A Nothing table gives a Nothing result. An empty table gives an empty collection.
             If dTbl Is Nothing Then

@@ -253,7 +253,7 @@ Namespace Belterex
             With NewEdeDataWorker.NewInstance
                 Dim args() As SqlParameter = New SqlParameter() {New SqlParameter("@CpBovin", bovin.CodePays), _
                                                                  New SqlParameter("@NumBovin", bovin.NumeroNational)}
-                Return CType(.GetDataRow(System.Data.CommandType.StoredProcedure, "belterex.sp_get_RVG_BOVIDE", args), System.Data.DataRow)
+                Return .GetDataRow(System.Data.CommandType.StoredProcedure, "belterex.sp_get_RVG_BOVIDE", args)
             End With
         End Function
 

@@ -120,7 +120,7 @@ Namespace Belterex
         Private Shared Function ReadData(ByVal code As String) As System.Data.DataRow
             With NewEdeDataWorker.NewInstance
                 Dim args() As Microsoft.Data.SqlClient.SqlParameter = New Microsoft.Data.SqlClient.SqlParameter() {New Microsoft.Data.SqlClient.SqlParameter("@CASORT", code)}
-                Return CType(.GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_RFSIPG_CauseSortie", args), System.Data.DataRow)
+                Return .GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_RFSIPG_CauseSortie", args)
             End With
         End Function
 
