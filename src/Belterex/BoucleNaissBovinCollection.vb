@@ -78,9 +78,9 @@ Namespace Belterex
         ''' This builds a collection from tags already in memory, with no database access.
         ''' </summary>
         Public Shared Shadows Function NewInstance(queryResult As IEnumerable(Of BoucleNaissBovin)) As BoucleNaissBovinCollection
-            Dim bovinColl As BoucleNaissBovinCollection = BoucleNaissBovinCollection.NewInstance()
-            bovinColl.InitializeCollection(queryResult)
-            Return bovinColl
+            Dim col As BoucleNaissBovinCollection = BoucleNaissBovinCollection.NewInstance()
+            col.InitializeCollection(queryResult)
+            Return col
         End Function
 
 #Region " Chargement par Cheptel/Disponible/Utilisé "
@@ -115,10 +115,10 @@ Namespace Belterex
         ''' </summary>
         Private Shared Function LoadDispo(numeroCheptel As IdentifiantCheptel, bDisponible As Boolean, bUtilise As Boolean, handler As EventHandler(Of DataProcessingEventArgs)) As BoucleNaissBovinCollection
             Dim dWork As NewLordarenDataWorker = NewEdeDataWorker.NewInstance()
-            Dim bovinColl As BoucleNaissBovinCollection = BoucleNaissBovinCollection.NewInstance()
+            Dim col As BoucleNaissBovinCollection = BoucleNaissBovinCollection.NewInstance()
             ' The handler is connected before the query so that the processing events raised while
             ' the table is read reach it. It is disconnected after the fill.
-            BaseDataEntityCollection(Of BoucleNaissBovin).ConnectDataProcessingEvents(bovinColl, dWork, handler)
+            BaseDataEntityCollection(Of BoucleNaissBovin).ConnectDataProcessingEvents(col, dWork, handler)
             ' The procedure takes the herd number alone. The herd's country code is not sent.
             Dim dTable As DataTable = CType(dWork, GallaTor.Data.SqlServer.SqlServerWorker).GetDataTable(handler, CommandType.StoredProcedure, "belterex.sp_getcol_SKB_Naiss",
                                                                                                            New SqlParameter("@Cheptel", numeroCheptel.Numero),
@@ -127,12 +127,12 @@ Namespace Belterex
             ' A missing table turns the result into Nothing instead of an empty collection.
             ' Callers must test for both.
             If dTable Is Nothing Then
-                bovinColl = Nothing
+                col = Nothing
             Else
-                bovinColl.Fill(True, dTable)
+                col.Fill(True, dTable)
             End If
-            BaseDataEntityCollection(Of BoucleNaissBovin).DisconnectDataProcessingEvents(bovinColl, dWork, handler)
-            Return bovinColl
+            BaseDataEntityCollection(Of BoucleNaissBovin).DisconnectDataProcessingEvents(col, dWork, handler)
+            Return col
         End Function
 #End Region
 
@@ -171,20 +171,20 @@ Namespace Belterex
             Dim dtMax As DateOnly = dtMaxAttribution.GetValueOrDefault(dtNow)
             Dim dtMin As DateOnly = dtMinAttribution.GetValueOrDefault(dtNow)
             Dim dWork As NewLordarenDataWorker = NewEdeDataWorker.NewInstance()
-            Dim bovinColl As BoucleNaissBovinCollection = BoucleNaissBovinCollection.NewInstance()
-            BaseDataEntityCollection(Of BoucleNaissBovin).ConnectDataProcessingEvents(bovinColl, dWork, handler)
+            Dim col As BoucleNaissBovinCollection = BoucleNaissBovinCollection.NewInstance()
+            BaseDataEntityCollection(Of BoucleNaissBovin).ConnectDataProcessingEvents(col, dWork, handler)
             Dim dTable As DataTable = CType(dWork, GallaTor.Data.SqlServer.SqlServerWorker).GetDataTable(handler, CommandType.StoredProcedure, "belterex.sp_getcol_SKB_CheptelDt",
                                                                                                            New SqlParameter("@NumCheptel", numeroCheptel.Numero),
                                                                                                            New SqlParameter("@MinDtAttribution", dtMin),
                                                                                                            New SqlParameter("@MaxDtAttribution", dtMax))
             ' A missing table gives Nothing, the same as in LoadDispo.
             If dTable Is Nothing Then
-                bovinColl = Nothing
+                col = Nothing
             Else
-                bovinColl.Fill(True, dTable)
+                col.Fill(True, dTable)
             End If
-            BaseDataEntityCollection(Of BoucleNaissBovin).DisconnectDataProcessingEvents(bovinColl, dWork, handler)
-            Return bovinColl
+            BaseDataEntityCollection(Of BoucleNaissBovin).DisconnectDataProcessingEvents(col, dWork, handler)
+            Return col
         End Function
 #End Region
 

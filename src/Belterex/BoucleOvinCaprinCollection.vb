@@ -59,9 +59,9 @@ Namespace Belterex
         ''' This builds a collection from tags already in memory, with no database access.
         ''' </summary>
         Public Shared Shadows Function NewInstance(queryResult As IEnumerable(Of BoucleOvinCaprin)) As BoucleOvinCaprinCollection
-            Dim bovinColl As BoucleOvinCaprinCollection = BoucleOvinCaprinCollection.NewInstance()
-            bovinColl.InitializeCollection(queryResult)
-            Return bovinColl
+            Dim col As BoucleOvinCaprinCollection = BoucleOvinCaprinCollection.NewInstance()
+            col.InitializeCollection(queryResult)
+            Return col
         End Function
 
         ''' <summary>
@@ -147,10 +147,10 @@ Namespace Belterex
             If numeroCheptel Is Nothing Then Throw New ArgumentNullException(NameOf(numeroCheptel))
 
             Dim dWork As NewLordarenDataWorker = NewEdeDataWorker.NewInstance()
-            Dim bovinColl As BoucleOvinCaprinCollection = BoucleOvinCaprinCollection.NewInstance()
+            Dim col As BoucleOvinCaprinCollection = BoucleOvinCaprinCollection.NewInstance()
             ' The handler is connected before the query so that events raised while the table is
             ' read reach it. It is disconnected after the fill.
-            BaseDataEntityCollection(Of BoucleOvinCaprin).ConnectDataProcessingEvents(bovinColl, dWork, handler)
+            BaseDataEntityCollection(Of BoucleOvinCaprin).ConnectDataProcessingEvents(col, dWork, handler)
             ' Both the herd's country code and its number are sent, unlike the cattle loaders by
             ' herd, which send the number only.
             Dim dTable As DataTable = CType(dWork, GallaTor.Data.SqlServer.SqlServerWorker).GetDataTable(handler, CommandType.StoredProcedure, "belterex.sp_getcol_REPOC",
@@ -160,12 +160,12 @@ Namespace Belterex
                                                                                                            New SqlParameter("@SsTyCo", sousTypeCommande))
             ' A missing table turns the result into Nothing instead of an empty collection.
             If dTable Is Nothing Then
-                bovinColl = Nothing
+                col = Nothing
             Else
-                bovinColl.Fill(True, dTable)
+                col.Fill(True, dTable)
             End If
-            BaseDataEntityCollection(Of BoucleOvinCaprin).DisconnectDataProcessingEvents(bovinColl, dWork, handler)
-            Return bovinColl
+            BaseDataEntityCollection(Of BoucleOvinCaprin).DisconnectDataProcessingEvents(col, dWork, handler)
+            Return col
         End Function
 
         ''' <summary>
@@ -176,9 +176,9 @@ Namespace Belterex
             If numeroCheptel Is Nothing Then Throw New ArgumentNullException(NameOf(numeroCheptel))
 
             Dim dWork As NewLordarenDataWorker = NewEdeDataWorker.NewInstance()
-            Dim bovinColl As BoucleOvinCaprinCollection = BoucleOvinCaprinCollection.NewInstance()
+            Dim col As BoucleOvinCaprinCollection = BoucleOvinCaprinCollection.NewInstance()
             ' The handler is wired before the query and unwired after the fill, as in LoadStock.
-            BaseDataEntityCollection(Of BoucleOvinCaprin).ConnectDataProcessingEvents(bovinColl, dWork, handler)
+            BaseDataEntityCollection(Of BoucleOvinCaprin).ConnectDataProcessingEvents(col, dWork, handler)
             Dim dTable As DataTable = CType(dWork, GallaTor.Data.SqlServer.SqlServerWorker).GetDataTable(handler, CommandType.StoredProcedure, "belterex.sp_getcol_V_REPOC_I1_SEUL",
                                                                                                            New SqlParameter("@CpCheptel", numeroCheptel.CodePays),
                                                                                                            New SqlParameter("@Cheptel", numeroCheptel.Numero),
@@ -186,12 +186,12 @@ Namespace Belterex
                                                                                                            New SqlParameter("@DtFin", dtFinRech))
             ' A missing table turns the result into Nothing, as in LoadStock.
             If dTable Is Nothing Then
-                bovinColl = Nothing
+                col = Nothing
             Else
-                bovinColl.Fill(True, dTable)
+                col.Fill(True, dTable)
             End If
-            BaseDataEntityCollection(Of BoucleOvinCaprin).DisconnectDataProcessingEvents(bovinColl, dWork, handler)
-            Return bovinColl
+            BaseDataEntityCollection(Of BoucleOvinCaprin).DisconnectDataProcessingEvents(col, dWork, handler)
+            Return col
         End Function
 
     End Class
