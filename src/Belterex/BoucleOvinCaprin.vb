@@ -355,13 +355,13 @@ Namespace Belterex
         ''' This read is shared by the five-argument Load and by ReloadDataRow, so both always hit
         ''' the same procedure with the same keys.
         ''' </summary>
-        Private Shared Function ReadData(codePays As String, numRepere As String, typeCommande As String, sousTypeCommande As String, NumFichierFabricant As String) As DataRow
+        Private Shared Function ReadData(codePays As String, numRepere As String, typeCommande As String, sousTypeCommande As String, numFichierFabricant As String) As DataRow
             Return CType(NewEdeDataWorker.NewInstance(), SqlServerWorker).GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_REPOC",
                                                                                      New SqlParameter("@CpRep", codePays),
                                                                                      New SqlParameter("@NumRep", numRepere),
                                                                                      New SqlParameter("@TyComm", typeCommande),
                                                                                      New SqlParameter("@SsTyCo", sousTypeCommande),
-                                                                                     New SqlParameter("@FicFab", NumFichierFabricant))
+                                                                                     New SqlParameter("@FicFab", numFichierFabricant))
         End Function
 
         Public Shared Function Load(codePays As String, numRepere As String, typeCommande As String, sousTypeCommande As String, numFichierFabricant As String) As BoucleOvinCaprin

@@ -127,14 +127,14 @@ Namespace Belterex
         Public Shared Function GetCountUniquementI1(numeroCheptel As IdentifiantCheptel, dtDebutRech As DateOnly, dtFinRech As DateOnly) As Integer
             If numeroCheptel Is Nothing Then Throw New ArgumentNullException(NameOf(numeroCheptel))
 
-            Dim i As Object = CType(NewEdeDataWorker.NewInstance(), SqlServerWorker).ExecuteScalar(CommandType.StoredProcedure, "belterex.sp_getcount_V_REPOC_I1_SEUL",
+            Dim res As Object = CType(NewEdeDataWorker.NewInstance(), SqlServerWorker).ExecuteScalar(CommandType.StoredProcedure, "belterex.sp_getcount_V_REPOC_I1_SEUL",
                                                                            New SqlParameter("@CpCheptel", numeroCheptel.CodePays),
                                                                            New SqlParameter("@Cheptel", numeroCheptel.Numero),
                                                                            New SqlParameter("@DtDeb", dtDebutRech),
                                                                            New SqlParameter("@DtFin", dtFinRech))
             ' A scalar returned as Nothing gives a count of 0.
-            If i IsNot Nothing Then
-                Return CType(i, Integer)
+            If res IsNot Nothing Then
+                Return CType(res, Integer)
             End If
             Return 0
         End Function
