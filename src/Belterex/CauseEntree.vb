@@ -139,11 +139,11 @@ Namespace Belterex
         ''' </summary>
         Private Shared ReadOnly Property Dictionary() As CauseEntreeDictionary
             Get
-                If _DicCauseSortie Is Nothing Then _DicCauseSortie = CauseEntreeDictionary.Load()
-                Return _DicCauseSortie
+                If _DicCauseEntree Is Nothing Then _DicCauseEntree = CauseEntreeDictionary.Load()
+                Return _DicCauseEntree
             End Get
         End Property
-        Private Shared _DicCauseSortie As CauseEntreeDictionary
+        Private Shared _DicCauseEntree As CauseEntreeDictionary
 
         ''' <summary>
         ''' An unknown code returns Nothing. A Nothing code throws ArgumentNullException from the
