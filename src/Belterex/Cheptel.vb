@@ -813,20 +813,20 @@ Namespace Belterex
             If numeroCheptel Is Nothing Then
                 Return Nothing
             End If
-            Dim dt As DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
+            Dim dRow As DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
                     .GetDataRow(CommandType.StoredProcedure, "dbo.sp_get_TIERS_NumeroTiers_Dernier", _
                                 New Microsoft.Data.SqlClient.SqlParameter("@TypeTiers", numeroCheptel.TypeTiers), _
                                 New Microsoft.Data.SqlClient.SqlParameter("@NumeroTiers", numeroCheptel.Numero))
             ' Only a row whose TypeTiers is 1 is accepted. A row for another kind of tiers is
             ' discarded, and the caller gets Nothing as if no row existed.
-            Return If(dt Is Nothing, Nothing, If(CInt(dt("TypeTiers")) = 1, dt, Nothing))
+            Return If(dRow Is Nothing, Nothing, If(CInt(dRow("TypeTiers")) = 1, dRow, Nothing))
         End Function
         Public Shared Function Load(numeroCheptel As IdentifiantCheptel) As Cheptel
             ArgumentNullException.ThrowIfNull(numeroCheptel, NameOf(numeroCheptel))
-            Dim dt As DataRow = ReadData(numeroCheptel)
-            If dt IsNot Nothing Then
+            Dim dRow As DataRow = ReadData(numeroCheptel)
+            If dRow IsNot Nothing Then
                 ' The row comes from a single-row lookup and is passed with position 1.
-                Return New Cheptel(dt, 1)
+                Return New Cheptel(dRow, 1)
             End If
             Return Nothing
         End Function
@@ -834,18 +834,18 @@ Namespace Belterex
             ' The holder number is passed to the procedure as given and is not checked here.
             ArgumentNullException.ThrowIfNull(numeroCheptel, NameOf(numeroCheptel))
             'Lit le dernier lien entre le cheptel et le détenteur
-            Dim dt As DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
+            Dim dRow As DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
                     .GetDataRow(CommandType.StoredProcedure, "dbo.sp_get_TIERS_NumeroTiers_Detenteur_DernierLien", _
                                 New Microsoft.Data.SqlClient.SqlParameter("@TypeTiers", numeroCheptel.TypeTiers), _
                                 New Microsoft.Data.SqlClient.SqlParameter("@NumeroTiers", numeroCheptel.Numero), _
                                 New Microsoft.Data.SqlClient.SqlParameter("@NumDetenteur", numDetenteur))
-            If dt IsNot Nothing Then
+            If dRow IsNot Nothing Then
                 ' This applies the same TypeTiers filter as ReadData, but compares the text form
                 ' of the column against "1".
-                If dt("TypeTiers").ToString <> "1" Then
+                If dRow("TypeTiers").ToString <> "1" Then
                     Return Nothing
                 End If
-                Return New Cheptel(dt, 1)
+                Return New Cheptel(dRow, 1)
             End If
             Return Nothing
         End Function
@@ -853,16 +853,16 @@ Namespace Belterex
             ' The date selects the association active on that day.
             ArgumentNullException.ThrowIfNull(numeroCheptel, NameOf(numeroCheptel))
             'Lit l'association active par rapport à la date d'activité
-            Dim dt As DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
+            Dim dRow As DataRow = CType(Data.NewInterServicesDataWorker.NewInstance(), CBSQL.SqlServerWorker) _
                  .GetDataRow(CommandType.StoredProcedure, "dbo.sp_get_TIERS_NumeroTiers_DtRech", _
                              New Microsoft.Data.SqlClient.SqlParameter("@TypeTiers", numeroCheptel.TypeTiers), _
                              New Microsoft.Data.SqlClient.SqlParameter("@NumeroTiers", numeroCheptel.Numero), _
                              New Microsoft.Data.SqlClient.SqlParameter("@DtRech", dtActivite))
-            If dt IsNot Nothing Then
-                If dt("TypeTiers").ToString <> "1" Then
+            If dRow IsNot Nothing Then
+                If dRow("TypeTiers").ToString <> "1" Then
                     Return Nothing
                 End If
-                Return New Cheptel(dt, 1)
+                Return New Cheptel(dRow, 1)
             End If
             Return Nothing
         End Function
