@@ -237,9 +237,8 @@ Namespace Belterex
                 If Me.Mouvements Is Nothing Then
                     Return Nothing
                 End If
-                Dim tri = (From m As MvtVosgienne In Me.Mouvements
-                          Order By m.DateEntree Descending)
-                Return tri(0)
+                Return (From m As MvtVosgienne In Me.Mouvements
+                          Order By m.DateEntree Descending)(0)
             End Get
         End Property
 

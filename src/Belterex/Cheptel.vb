@@ -403,8 +403,7 @@ Namespace Belterex
         ''' <summary>Sets InfoCheptel.</summary>
         Protected Overrides Sub LoadInfoCheptel()
             ' The result is passed on even when it is Nothing.
-            Dim infCh As InfoCheptel = Belterex.InfoCheptel.Load(Me)
-            SetInfoCheptel(infCh)
+            SetInfoCheptel(Belterex.InfoCheptel.Load(Me))
             MyBase.LoadInfoCheptel()
         End Sub
         ''' <summary>
