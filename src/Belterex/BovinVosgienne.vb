@@ -237,9 +237,8 @@ Namespace Belterex
                 If Me.Mouvements Is Nothing Then
                     Return Nothing
                 End If
-                Dim tri = (From m As MvtVosgienne In Me.Mouvements
-                          Order By m.DateEntree Descending)
-                Return tri(0)
+                Return (From m As MvtVosgienne In Me.Mouvements
+                          Order By m.DateEntree Descending)(0)
             End Get
         End Property
 
@@ -253,7 +252,7 @@ Namespace Belterex
             With NewEdeDataWorker.NewInstance
                 Dim args() As SqlParameter = New SqlParameter() {New SqlParameter("@CpBovin", bovin.CodePays), _
                                                                  New SqlParameter("@NumBovin", bovin.NumeroNational)}
-                Return CType(.GetDataRow(System.Data.CommandType.StoredProcedure, "belterex.sp_get_RVG_BOVIDE", args), System.Data.DataRow)
+                Return .GetDataRow(System.Data.CommandType.StoredProcedure, "belterex.sp_get_RVG_BOVIDE", args)
             End With
         End Function
 
