@@ -35,9 +35,9 @@ Namespace Belterex
         End Function
 
         Public Shared Shadows Function NewInstance(queryResult As IEnumerable(Of LigneCdeOvinCaprin)) As LigneCdeOvinCaprinCollection
-            Dim Elt As LigneCdeOvinCaprinCollection = NewInstance()
-            Elt.InitializeCollection(queryResult)
-            Return Elt
+            Dim col As LigneCdeOvinCaprinCollection = NewInstance()
+            col.InitializeCollection(queryResult)
+            Return col
         End Function
 #End Region
 
