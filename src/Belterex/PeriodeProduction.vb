@@ -117,18 +117,16 @@ Public NotInheritable Class PeriodeProduction
     Protected Overrides Sub FillEntityFromDataRow(ByVal dRow As DataRow, ByVal rowPosition As Integer)
         ArgumentNullException.ThrowIfNull(dRow, NameOf(dRow))
 
-        Dim dr As DataRow = dRow
-
         ' ToString turns a DBNull column into an empty string, so a missing country or number
         ' gives an identifier with empty parts rather than an error.
-        Me._NumeroCheptel = New IdentifiantCheptel(dr("CpCheptel").ToString, dr("Cheptel").ToString)
+        Me._NumeroCheptel = New IdentifiantCheptel(dRow("CpCheptel").ToString, dRow("Cheptel").ToString)
 
-        Me._Espece = dr("Espece").ToString
+        Me._Espece = dRow("Espece").ToString
         ' The label is resolved once, at fill time. A later ResetReferences does not change labels
         ' already held by loaded periods.
         Me._LibEspece = PeriodeProduction.EspeceDictionary(Me._Espece).LibParam
-        Me._DtDebPr = DateOnlyHelper.FromDB(dr, "TDDebPr")
-        Me._DtFinPr = DateOnlyHelper.FromDB(dr, "TDFinPr")
+        Me._DtDebPr = DateOnlyHelper.FromDB(dRow, "TDDebPr")
+        Me._DtFinPr = DateOnlyHelper.FromDB(dRow, "TDFinPr")
     End Sub
 
     ' Impl�mente la propri�t� abstraite ReloadDataRow

@@ -131,17 +131,15 @@ Public NotInheritable Class Race
     Protected Overrides Sub FillEntityFromDataRow(ByVal dRow As DataRow, ByVal rowPosition As Integer)
         ArgumentNullException.ThrowIfNull(dRow, NameOf(dRow))
 
-        Dim dr As DataRow = dRow
-
-        Me._CodeRace = dr("CORABO").ToString
-        Me._LibRace = dr("LIBELO").ToString
+        Me._CodeRace = dRow("CORABO").ToString
+        Me._LibRace = dRow("LIBELO").ToString
         ' A null gestation length becomes 0. A value outside the Short range, -32768 to 32767,
         ' makes the conversion throw.
-        Me._DureeGestation = If(dr.IsNull("DUGEST"), 0S, CType(dr("DUGEST"), Short))
+        Me._DureeGestation = If(dRow.IsNull("DUGEST"), 0S, CType(dRow("DUGEST"), Short))
         ' For TYRACE, "V" gives meat and "M" gives mixed. Any other non-null value gives dairy,
         ' and null gives undefined.
-        If Not dr.IsNull("TYRACE") Then
-            Select Case dr("TYRACE").ToString
+        If Not dRow.IsNull("TYRACE") Then
+            Select Case dRow("TYRACE").ToString
                 Case "V"
                     Me._TypeProdSIG = TypeProduction.Viande
                 Case "M"
@@ -154,7 +152,7 @@ Public NotInheritable Class Race
         End If
         ' The column's number maps directly onto TypeProduction member values. The column must be
         ' non-null, because DBNull fails the conversion.
-        Me._TypeProd67 = CType(dr("TypeProduction"), TypeProduction)
+        Me._TypeProd67 = CType(dRow("TypeProduction"), TypeProduction)
     End Sub
 
     ' Impl�mente la propri�t� abstraite ReloadDataRow
