@@ -265,8 +265,7 @@ Namespace Belterex
         ''' Méthode de création d'une collection vierge
         ''' </summary>
         Public Shared Function NewInstance() As EffectifBovinPresentCollection
-            Dim obj As New EffectifBovinPresentCollection
-            Return obj
+            Return New EffectifBovinPresentCollection
         End Function
 
         ''' <summary>

@@ -437,8 +437,7 @@ Namespace Belterex
         ''' Méthode de création d'une collection vierge
         ''' </summary>
         Public Shared Function NewInstance() As EntiteTracabiliteCollection
-            Dim obj As New EntiteTracabiliteCollection
-            Return obj
+            Return New EntiteTracabiliteCollection
         End Function
 
         ''' <summary>
