@@ -96,11 +96,10 @@ Namespace Belterex
             ArgumentNullException.ThrowIfNull(mere)
 
             Dim worker As NewLordarenDataWorker = NewEdeDataWorker.NewInstance()
-            Dim dRow As DataRow = worker.GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_FG",
+            Return worker.GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_FG",
                                                     New SqlParameter("@CpMere", mere.CodePays),
                                                     New SqlParameter("@NumMere", mere.NumeroNational),
                                                     New SqlParameter("@DtFinGestation", dtFinGestation))
-            Return dRow
         End Function
 
 #End Region

@@ -97,11 +97,10 @@ Namespace Belterex
             ArgumentNullException.ThrowIfNull(mere)
 
             Dim worker As NewLordarenDataWorker = NewEdeDataWorker.NewInstance()
-            Dim dRow As DataRow = worker.GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_V_RVG_FG",
+            Return worker.GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_V_RVG_FG",
                                                     New SqlParameter("@CpMere", mere.CodePays),
                                                     New SqlParameter("@NumMere", mere.NumeroNational),
                                                     New SqlParameter("@DtFinGestation", dtFinGestation))
-            Return dRow
         End Function
 
 #End Region

@@ -1103,8 +1103,7 @@ Public NotInheritable Class InfoCheptel
         Dim p2 As New SqlParameter("@Cheptel", numeroCheptel.Numero)
 
         ' Only one row is used. Load treats a Nothing result as a herd that was not found.
-        Dim row As DataRow = worker.GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_CHS", New SqlParameter() {p1, p2})
-        Return row
+        Return worker.GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_CHS", New SqlParameter() {p1, p2})
 
     End Function
 
