@@ -104,16 +104,14 @@ Public NotInheritable Class IndicatifOvinCaprin
     Protected Overrides Sub FillEntityFromDataRow(ByVal dRow As DataRow, ByVal rowPosition As Integer)
         ArgumentNullException.ThrowIfNull(dRow, NameOf(dRow))
 
-        Dim dr As DataRow = dRow
-
         ' ToString turns a DBNull column into an empty string, so a missing country or number
         ' gives an identifier with empty parts rather than an error.
-        Me._NumeroCheptel = New IdentifiantCheptel(dr("CpCheptel").ToString, dr("Cheptel").ToString)
+        Me._NumeroCheptel = New IdentifiantCheptel(dRow("CpCheptel").ToString, dRow("Cheptel").ToString)
 
-        Me._Indicatif = dr("Indicatif").ToString.Trim
-        Me._DtDebAff = DateOnlyHelper.FromDB(dr, "TDDebAff")
+        Me._Indicatif = dRow("Indicatif").ToString.Trim
+        Me._DtDebAff = DateOnlyHelper.FromDB(dRow, "TDDebAff")
         ' A NULL end date gives Nothing: the code is still assigned to the herd.
-        Me._DtFinAff = DateOnlyHelper.FromDB(dr, "TDFinAff")
+        Me._DtFinAff = DateOnlyHelper.FromDB(dRow, "TDFinAff")
     End Sub
 
     ' Implémente la propriété abstraite ReloadDataRow
