@@ -35,9 +35,9 @@ Namespace Belterex
         End Function
 
         Public Shared Shadows Function NewInstance(queryResult As IEnumerable(Of Lactation)) As LactationCollection
-            Dim Elt As LactationCollection = NewInstance()
-            Elt.InitializeCollection(queryResult)
-            Return Elt
+            Dim col As LactationCollection = NewInstance()
+            col.InitializeCollection(queryResult)
+            Return col
         End Function
 #End Region
 

@@ -35,9 +35,9 @@ Namespace Belterex
         End Function
 
         Public Shared Shadows Function NewInstance(queryResult As IEnumerable(Of LactationVosgienne)) As LactationVosgienneCollection
-            Dim Elt As LactationVosgienneCollection = NewInstance()
-            Elt.InitializeCollection(queryResult)
-            Return Elt
+            Dim col As LactationVosgienneCollection = NewInstance()
+            col.InitializeCollection(queryResult)
+            Return col
         End Function
 
 #End Region
