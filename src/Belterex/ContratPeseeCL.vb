@@ -327,9 +327,9 @@ Public NotInheritable Class ContratPeseeCL
             'Pour r�cup�rer la clef du type de contrat, il faut utiliser le dictionnaire de conversion.
 
             'Est ce qu'on est en clef ?
-            Dim cl = UniteLaitiere.Load(_Cheptel)
+            Dim uL = UniteLaitiere.Load(_Cheptel)
             ' If no milk unit is found for the herd, the contract counts as not "clef".
-            Dim isClef As Boolean = If(cl IsNot Nothing, cl.CodeClef, False)
+            Dim isClef As Boolean = If(uL IsNot Nothing, uL.CodeClef, False)
 
             'R�cup�ration via le dictionnaire de d�finition des types de contrat.
             Return TypeProtocolePeseeCLDictionary.GetTypeContratCL(_CodRespMesur, _CodRobTrai, _FRPACL, isClef)
@@ -344,9 +344,9 @@ Public NotInheritable Class ContratPeseeCL
             ' A new dictionary is built on every call. Me.TypeProtocolePeseeCL is evaluated twice
             ' below, and each evaluation loads the milk unit. When the computed type has no entry,
             ' the "## ERROR ##" marker is returned instead of throwing.
-            Dim CL As New TypeProtocolePeseeCLDictionary
-            If CL.ContainsKey(Me.TypeProtocolePeseeCL) = False Then Return "## ERROR ##"
-            Return CL(Me.TypeProtocolePeseeCL)
+            Dim dico As New TypeProtocolePeseeCLDictionary
+            If dico.ContainsKey(Me.TypeProtocolePeseeCL) = False Then Return "## ERROR ##"
+            Return dico(Me.TypeProtocolePeseeCL)
         End Get
     End Property
 
