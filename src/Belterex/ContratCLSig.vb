@@ -316,10 +316,10 @@ Public NotInheritable Class ContratCLSig
     Public ReadOnly Property TypeContratCL As TypageProtocolePeseeCL
         Get
             Dim uL As UniteLaitiere = UniteLaitiere.Load(Me._NumeroCheptel)
-            ' isSigna is True only when a UniteLaitiere is found and its CodeClef is True.
-            Dim isSigna As Boolean = uL IsNot Nothing AndAlso uL.CodeClef = True
+            ' isClef is True only when a UniteLaitiere is found and its CodeClef is True.
+            Dim isClef As Boolean = uL IsNot Nothing AndAlso uL.CodeClef = True
 
-            Return DictionarySpecialized.TypeProtocolePeseeCLDictionary.GetTypeContratCL(Me._ResponsableMesure, Me._NbTraiteObserve, Me._FreqPassage, isSigna)
+            Return DictionarySpecialized.TypeProtocolePeseeCLDictionary.GetTypeContratCL(Me._ResponsableMesure, Me._NbTraiteObserve, Me._FreqPassage, isClef)
         End Get
     End Property
 
