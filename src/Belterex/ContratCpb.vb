@@ -379,14 +379,14 @@ Namespace Belterex
                                          typeContrat As String
                                         ) As DataRow
 
-            Dim retTable As DataRow = Nothing
+            Dim dRow As DataRow = Nothing
 
             ' A Nothing identifier returns Nothing without touching the database; Load checks the
             ' identifier before calling, ReloadDataRow does not.
             If numeroCheptel IsNot Nothing Then
 
                 With NewEdeDataWorker.NewInstance
-                    retTable = .GetDataRow(CommandType.StoredProcedure,
+                    dRow = .GetDataRow(CommandType.StoredProcedure,
                                             "belterex.sp_get_ECB",
                                             New SqlParameter("@CpCheptel", numeroCheptel.CodePays),
                                             New SqlParameter("@Cheptel", numeroCheptel.Numero),
@@ -397,7 +397,7 @@ Namespace Belterex
 
             End If
 
-            Return retTable
+            Return dRow
 
         End Function
 
