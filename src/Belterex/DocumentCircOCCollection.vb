@@ -38,8 +38,7 @@ Namespace Belterex
         ''' Méthode de création d'une collection vierge
         ''' </summary>
         Public Shared Function NewInstance() As DocumentCircOCCollection
-            Dim obj As New DocumentCircOCCollection
-            Return obj
+            Return New DocumentCircOCCollection
         End Function
 
         ''' <summary>
