@@ -46,9 +46,9 @@ Namespace Belterex
         ''' </summary>
         Public Shared Function NewInstance(ByVal queryResult As IEnumerable(Of DocumentCircOC)) As DocumentCircOCCollection
             ' Starts from an empty collection, then fills it from the query result.
-            Dim obj As DocumentCircOCCollection = NewInstance()
-            obj.InitializeCollection(queryResult)
-            Return obj
+            Dim col As DocumentCircOCCollection = NewInstance()
+            col.InitializeCollection(queryResult)
+            Return col
         End Function
 
         ''' <summary>
