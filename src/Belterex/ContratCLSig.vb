@@ -159,7 +159,7 @@ Public NotInheritable Class ContratCLSig
             Case "68"
                 Me._Departement = GallaTor.Objets.References.Departement.OHautRhin
             Case Else
-                Me._Departement = GallaTor.Objets.References.Departement.NonDefini
+                Me._Departement = CType(0, GallaTor.Objets.References.Departement)
         End Select
 
     End Sub
