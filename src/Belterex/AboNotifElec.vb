@@ -15,7 +15,7 @@ Public NotInheritable Class AboNotifElec
     Inherits DataEntity
     Implements Domain.Entities.ISimpleAdresse, ICopyable(Of AboNotifElec)
 
-#Region " Construction / dispoSition "
+#Region " Construction / disposition "
 
     Private Sub New(ByVal dRow As DataRow, ByVal rowPosition As Integer)
         MyBase.New(dRow, rowPosition)
