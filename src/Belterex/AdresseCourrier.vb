@@ -421,9 +421,9 @@ Namespace Belterex
         ''' Wraps an existing sequence in a new collection instead of querying the database.
         ''' </summary>
         Public Shared Function NewInstance(ByVal queryResult As IEnumerable(Of AdresseCourrier)) As AdresseCourrierCollection
-            Dim _NewInstance As AdresseCourrierCollection = NewInstance()
-            _NewInstance.InitializeCollection(queryResult)
-            Return _NewInstance
+            Dim col As AdresseCourrierCollection = NewInstance()
+            col.InitializeCollection(queryResult)
+            Return col
         End Function
 
 #End Region

@@ -382,9 +382,9 @@ Namespace Belterex
         End Function
 
         Public Shared Function NewInstance(ByVal queryResult As IEnumerable(Of AdresseSite)) As AdresseSiteCollection
-            Dim _NewInstance As AdresseSiteCollection = NewInstance()
-            _NewInstance.InitializeCollection(queryResult)
-            Return _NewInstance
+            Dim col As AdresseSiteCollection = NewInstance()
+            col.InitializeCollection(queryResult)
+            Return col
         End Function
 
 #End Region
