@@ -238,7 +238,7 @@ Namespace Belterex
                     Return Nothing
                 End If
                 Return (From m As MvtVosgienne In Me.Mouvements
-                          Order By m.DateEntree Descending)(0)
+                       Order By m.DateEntree Descending)(0)
             End Get
         End Property
 

@@ -387,12 +387,12 @@ Namespace Belterex
 
                 With NewEdeDataWorker.NewInstance
                     dRow = .GetDataRow(CommandType.StoredProcedure,
-                                            "belterex.sp_get_ECB",
-                                            New SqlParameter("@CpCheptel", numeroCheptel.CodePays),
-                                            New SqlParameter("@Cheptel", numeroCheptel.Numero),
-                                            New SqlParameter("@dtDebut", dtDebut),
-                                            New SqlParameter("@CodeRace", codeRace),
-                                            New SqlParameter("@TypeContrat", typeContrat))
+                                       "belterex.sp_get_ECB",
+                                       New SqlParameter("@CpCheptel", numeroCheptel.CodePays),
+                                       New SqlParameter("@Cheptel", numeroCheptel.Numero),
+                                       New SqlParameter("@dtDebut", dtDebut),
+                                       New SqlParameter("@CodeRace", codeRace),
+                                       New SqlParameter("@TypeContrat", typeContrat))
                 End With
 
             End If

@@ -97,9 +97,9 @@ Namespace Belterex
 
             Dim worker As NewLordarenDataWorker = NewEdeDataWorker.NewInstance()
             Return worker.GetDataRow(CommandType.StoredProcedure, "belterex.sp_get_FG",
-                                                    New SqlParameter("@CpMere", mere.CodePays),
-                                                    New SqlParameter("@NumMere", mere.NumeroNational),
-                                                    New SqlParameter("@DtFinGestation", dtFinGestation))
+                                     New SqlParameter("@CpMere", mere.CodePays),
+                                     New SqlParameter("@NumMere", mere.NumeroNational),
+                                     New SqlParameter("@DtFinGestation", dtFinGestation))
         End Function
 
 #End Region
