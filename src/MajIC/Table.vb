@@ -425,10 +425,10 @@ Namespace MajIC
                 ' Setters raise change events only when the value really differs, so assigning the
                 ' same value raises nothing.
                 If Not Object.Equals(Me._CdElement, value) Then
-                    MyBase.OnPropertyChanging(New String() {"CodeElement"})
+                    MyBase.OnPropertyChanging("CodeElement")
                     Me._CdElement = value
                     Me._Loaded_Element = False
-                    MyBase.OnPropertyChanged(New String() {"CodeElement"})
+                    MyBase.OnPropertyChanged("CodeElement")
                 End If
             End Set
         End Property
@@ -439,9 +439,9 @@ Namespace MajIC
             End Get
             Set(ByVal value As String)
                 If Not Object.Equals(Me._TitreTable, value) Then
-                    MyBase.OnPropertyChanging(New String() {"TitreTable"})
+                    MyBase.OnPropertyChanging("TitreTable")
                     Me._TitreTable = value
-                    MyBase.OnPropertyChanged(New String() {"TitreTable"})
+                    MyBase.OnPropertyChanged("TitreTable")
                 End If
             End Set
         End Property
@@ -455,9 +455,9 @@ Namespace MajIC
                     ' A new StoredProcs is parsed from the full name, so ProcDebut then returns a
                     ' different object and is announced as well. A reference taken earlier from
                     ' ProcDebut keeps the old procedure.
-                    MyBase.OnPropertyChanging(New String() {"ProcDebutFullName", "ProcDebut"})
+                    MyBase.OnPropertyChanging("ProcDebutFullName", "ProcDebut")
                     Me._SpDebut = New StoredProcs(value)
-                    MyBase.OnPropertyChanged(New String() {"ProcDebutFullName", "ProcDebut"})
+                    MyBase.OnPropertyChanged("ProcDebutFullName", "ProcDebut")
                 End If
             End Set
         End Property
@@ -475,9 +475,9 @@ Namespace MajIC
             Set(value As String)
                 If Not Object.Equals(Me._SpChargement.Id, value) Then
                     ' As for ProcDebutFullName, ProcChargement is replaced by a new object.
-                    MyBase.OnPropertyChanging(New String() {"ProcChargementFullName", "ProcChargement"})
+                    MyBase.OnPropertyChanging("ProcChargementFullName", "ProcChargement")
                     Me._SpChargement = New StoredProcs(value)
-                    MyBase.OnPropertyChanged(New String() {"ProcChargementFullName", "ProcChargement"})
+                    MyBase.OnPropertyChanged("ProcChargementFullName", "ProcChargement")
                 End If
             End Set
         End Property
@@ -494,9 +494,9 @@ Namespace MajIC
             End Get
             Set(ByVal value As String)
                 If Not Object.Equals(Me._NomTableLocale, value) Then
-                    MyBase.OnPropertyChanging(New String() {"NomTableLocale"})
+                    MyBase.OnPropertyChanging("NomTableLocale")
                     Me._NomTableLocale = value
-                    MyBase.OnPropertyChanged(New String() {"NomTableLocale"})
+                    MyBase.OnPropertyChanged("NomTableLocale")
                 End If
             End Set
         End Property
@@ -507,9 +507,9 @@ Namespace MajIC
             End Get
             Set(ByVal value As ModeEffacement)
                 If Not Object.Equals(Me._ModeEffacement, value) Then
-                    MyBase.OnPropertyChanging(New String() {"ModeEffacement"})
+                    MyBase.OnPropertyChanging("ModeEffacement")
                     Me._ModeEffacement = value
-                    MyBase.OnPropertyChanged(New String() {"ModeEffacement"})
+                    MyBase.OnPropertyChanged("ModeEffacement")
                 End If
             End Set
         End Property
@@ -520,9 +520,9 @@ Namespace MajIC
             End Get
             Set(ByVal value As String)
                 If Not Object.Equals(Me._CondEffacement, value) Then
-                    MyBase.OnPropertyChanging(New String() {"SqlEffacement"})
+                    MyBase.OnPropertyChanging("SqlEffacement")
                     Me._CondEffacement = value
-                    MyBase.OnPropertyChanged(New String() {"SqlEffacement"})
+                    MyBase.OnPropertyChanged("SqlEffacement")
                 End If
             End Set
         End Property
@@ -534,9 +534,9 @@ Namespace MajIC
             Set(ByVal value As String)
                 If Not Object.Equals(Me._SpFin.Id, value) Then
                     ' As for ProcDebutFullName, ProcFin is replaced by a new object.
-                    MyBase.OnPropertyChanging(New String() {"ProcFinFullName", "ProcFin"})
+                    MyBase.OnPropertyChanging("ProcFinFullName", "ProcFin")
                     Me._SpFin = New StoredProcs(value)
-                    MyBase.OnPropertyChanged(New String() {"ProcFinFullName", "ProcFin"})
+                    MyBase.OnPropertyChanged("ProcFinFullName", "ProcFin")
                 End If
             End Set
         End Property
@@ -554,9 +554,9 @@ Namespace MajIC
 
             Set(ByVal value As Date)
                 If Not Object.Equals(Me._DtMajOK, value) Then
-                    MyBase.OnPropertyChanging(New String() {"DateMajOk", "LibelleMajOk"})
+                    MyBase.OnPropertyChanging("DateMajOk", "LibelleMajOk")
                     Me._DtMajOK = value
-                    MyBase.OnPropertyChanged(New String() {"DateMajOk", "LibelleMajOk"})
+                    MyBase.OnPropertyChanged("DateMajOk", "LibelleMajOk")
                 End If
             End Set
         End Property
@@ -575,9 +575,9 @@ Namespace MajIC
             End Get
             Set(ByVal value As Int32)
                 If Not Object.Equals(Me._NbEnr, value) Then
-                    MyBase.OnPropertyChanging(New String() {"NombreEnregristrements", "LibelleNombreEnregristrements"})
+                    MyBase.OnPropertyChanging("NombreEnregristrements", "LibelleNombreEnregristrements")
                     Me._NbEnr = value
-                    MyBase.OnPropertyChanged(New String() {"NombreEnregristrements", "LibelleNombreEnregristrements"})
+                    MyBase.OnPropertyChanged("NombreEnregristrements", "LibelleNombreEnregristrements")
                 End If
             End Set
         End Property
@@ -598,9 +598,9 @@ Namespace MajIC
             End Get
             Set(ByVal value As Int64)
                 If Not Object.Equals(Me._TpsExec, value) Then
-                    MyBase.OnPropertyChanging(New String() {"TicksExecution", "DureeExecution"})
+                    MyBase.OnPropertyChanging("TicksExecution", "DureeExecution")
                     Me._TpsExec = value
-                    MyBase.OnPropertyChanged(New String() {"TicksExecution", "DureeExecution"})
+                    MyBase.OnPropertyChanged("TicksExecution", "DureeExecution")
                 End If
             End Set
         End Property
@@ -659,9 +659,9 @@ Namespace MajIC
             ' Any list change is reported as a change of InstructionsSql. While
             ' GetElementIsProcessingMajSync(e) is true, the data state is kept as it is.
             If GetElementIsProcessingMajSync(e) Then
-                MyBase.OnPropertyChangedWithKeepDatastate(New String() {"InstructionsSql"})
+                MyBase.OnPropertyChangedWithKeepDatastate("InstructionsSql")
             Else
-                MyBase.OnPropertyChanged(New String() {"InstructionsSql"})
+                MyBase.OnPropertyChanged("InstructionsSql")
             End If
         End Sub
 #End Region
