@@ -211,8 +211,7 @@ Namespace MajIC
                 Exit Sub
             End If
 
-            ' A value of 0 is treated as no connection type chosen.
-            If _CdConnexion = 0 Then
+            If _CdConnexion = ConnexionRechargement.NonDefini Then
                 GallaTor.UI.Core.UserMessage.MessageWarning(Me.WarnTitleSaisieIncomplete, "Le type de connexion est obligatoire !")
                 e.Validated = False
                 Exit Sub

@@ -292,8 +292,7 @@ Namespace MajIC
             End If
 
             ' Mode d'effacement
-            If Me._ModeEffacement = 0 Then
-                ' A ModeEffacement of 0 counts as undefined.
+            If Me._ModeEffacement = Lordaren.Elevage.Objets.MajIC.ModeEffacement.NonDefini Then
                 UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "Le mode d'effacement doit être défini !")
                 e.Validated = False
                 Exit Sub
