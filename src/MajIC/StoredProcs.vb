@@ -233,8 +233,8 @@ Public NotInheritable Class StoredProcsCollection
 
 #Region "Methods"
 
-    Public Overloads Sub Add(ByVal dbId As String, ByVal name As String, ByVal procName As String)
-        Dim sp As New StoredProcs(dbId, name, procName)
+    Public Overloads Sub Add(ByVal dbId As String, ByVal schemaName As String, ByVal procName As String)
+        Dim sp As New StoredProcs(dbId, schemaName, procName)
         Me.Add(sp)
     End Sub
 
