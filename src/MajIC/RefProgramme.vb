@@ -118,7 +118,7 @@ Public NotInheritable Class RefProgramme
             Me._IDProg = .ReadOptimizedString
             Me._Description = .ReadOptimizedString
 
-            Me._Loaded_Progs = reader.ReadBoolean
+            Me._Loaded_Progs = .ReadBoolean
             Me._Progs = DirectCast(.ReadObject, ProgrammationCollection)
         End With
     End Sub 'InternalDeserializeOwnedData
@@ -333,11 +333,8 @@ Public NotInheritable Class RefProgramme
 #Region "Méthodes métier"
 
     Private Shared Function ReadData(ByVal sIDProg As String) As DataRow
-        Dim cParameters As Microsoft.Data.SqlClient.SqlParameter() = {
-            New Microsoft.Data.SqlClient.SqlParameter("@IdProg", sIDProg)
-        }
-
-        Return NewEdeDataWorker.NewInstance().GetDataRow(System.Data.CommandType.StoredProcedure, "progs.sp_get_MAJIC_PROG_REF", cParameters)
+        Return NewEdeDataWorker.NewInstance().GetDataRow(System.Data.CommandType.StoredProcedure, "progs.sp_get_MAJIC_PROG_REF",
+                                                         New Microsoft.Data.SqlClient.SqlParameter("@IdProg", sIDProg))
     End Function 'ReadData
 
     ''' <summary>
